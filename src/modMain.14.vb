@@ -10,36 +10,6 @@ Imports System.Deployment.Application
 Module modMain
 
 #Region "modMain"
-    ''' <summary>
-    ''' Every routine below reads these keys and column names, so they must be set before any
-    ''' conversion runs.
-    ''' </summary>
-    Public DEED_KEY As String
-    Public deedDocumentsTable As String
-    Public DD_214_KEY As String
-    Public PLAT_KEY As String
-    Public LIS_PENDEN_KEY As String
-    Public POA_KEY As String
-    Public LIEN_KEY As String
-
-    Public sDocNumberField As String
-    Public sOrigDocNumberField As String
-    Public legalCityField As String
-    Public legalSubdivisionField As String
-    Public legalBlockField As String
-    Public legalLotField As String
-    Public legalTwpField As String
-    Public legalRgeField As String
-    Public legalSecField As String
-    Public legalNotesField As String
-    Public legal1Field As String
-    Public legal2Field As String
-    Public legal3Field As String
-    Public legalPageField As String
-    Public legalAbstractNumberField As String
-    Public legalParcelNumberField As String
-    Public legalSurveyNameField As String
-    Public legalSortOrderField As String
 
 
     ''' <summary>
