@@ -129,7 +129,7 @@ Partial Module modMain
                         CityID = GetCityIDBySubdivId(sqlDestConnection, subId)
                         If CityID = 0 Then
                             ' A subdivision with no city (0) falls back to the "No City" lookup.
-                            CityID = GetCityIDBySubdivId(sqlDestConnection, "No City")
+                            CityID = GetCityIDByName(sqlDestConnection, "No City")
                         End If
                         newLegal.setCityID(CityID)
                     End If
@@ -145,7 +145,7 @@ Partial Module modMain
 
                 Dim thisLegal = newLegal.Validate
 
-                StoreLegal(thisLegal)
+                Legals.StoreLegal(thisLegal)
 
             Else
                 'Document was not found in the database
@@ -267,7 +267,7 @@ Partial Module modMain
                         Dim sort As Integer = getLegalSort(sqlDestConnection, DocID)
                         newLegal.setLegalSort(sort + 1)
                         Dim thisLegal = newLegal.Validate
-                        StoreLegal(thisLegal)
+                        Legals.StoreLegal(thisLegal)
 
                     Else
                         ' The raw source value is kept in OriginalValue so the record can be
@@ -416,7 +416,7 @@ Partial Module modMain
 
                 Dim thisLegal = newLegal.Validate
 
-                StoreLegal(thisLegal)
+                Legals.StoreLegal(thisLegal)
 
             Else
                 'Document was not found in the database

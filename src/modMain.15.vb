@@ -266,11 +266,11 @@ Partial Module modMain
                     ' The image is opened only to count its pages and is disposed at once, because
                     ' Image.FromFile keeps the file locked until then. The split and the move
                     ' below need it unlocked.
-                    Dim img As System.Drawing.Bitmap = CType(System.Drawing.Image.FromFile(fileName), System.Drawing.Bitmap)
+                    Dim img As System.Drawing.Bitmap = CType(System.Drawing.Image.FromStream(New MemoryStream(File.ReadAllBytes(fileName))), System.Drawing.Bitmap)
                     Dim pgcount As Integer = img.GetFrameCount(Drawing.Imaging.FrameDimension.Page)
                     img.Dispose()
                     'Get filename without _0001 suffix
-                    Dim tifRoot As String = fileName.Substring(fileName.LastIndexOf("\") + 1)
+                    Dim tifRoot As String = Path.GetFileName(fileName)
                     ' For example, "C:\src\a\123.tif" gives "123".
                     tifRoot = tifRoot.Substring(0, tifRoot.LastIndexOf("."))
                     If pgcount > 1 Then

@@ -188,7 +188,7 @@ Partial Module modMain
                 'Verify file exists
                 If IO.File.Exists(realSrcPath + filename) Then
                     'Check if file is Multi-page tif
-                    Dim bmp As Bitmap = CType(System.Drawing.Image.FromFile(realSrcPath + filename), Bitmap)
+                    Dim bmp As Bitmap = CType(System.Drawing.Image.FromStream(New MemoryStream(File.ReadAllBytes(realSrcPath + filename))), Bitmap)
                     Dim iNumFrames As Integer = bmp.GetFrameCount(System.Drawing.Imaging.FrameDimension.Page)
                     'Split the file if it is a multi-page tiff
                     If iNumFrames > 1 Then
@@ -214,7 +214,8 @@ Partial Module modMain
                             Dim invalid As Image = New Image()
                             invalid = validator.Validate()
                             If Not (IsNothing(invalid)) Then
-                                SetAndMoveImages(invalid, realSrcPath + filename, destPath + relativePath, sqlDestConnection, CopyOrMoveImage.Move)
+                                ' The split wrote docNumber_0001.tif... counted from 1, so frame j - pg + 1 is page j.
+                                SetAndMoveImages(invalid, realSrcPath + docNumber + "_" + (j - pg + 1).ToString.PadLeft(4, "0") + ".tif", destPath + relativePath, sqlDestConnection, CopyOrMoveImage.Move)
                             End If
                         Next
                         ' The multi-page original is deleted only for Move. With Copy, it stays

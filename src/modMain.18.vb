@@ -219,7 +219,7 @@ End Module
                     logs.Add(
                         New ConversionStorage.Domain.ConversionLog With {.DocNumber = logTemplate.DocNumber,
                         .ConversionSection = logTemplate.ConversionSection,
-                        .Type = GlobalEnums.LogType.Comment,
+                        .Type = GlobalEnums.LogType.Comment.ToString(),
                         .Comment = "Truncating Assessor Number",
                         .Exception = "Assessor Number value is longer than 30 characters, truncating this value",
                         .OriginalValue = AssessorNumber,
@@ -239,7 +239,7 @@ End Module
         Public Function Validate() As ConversionStorage.Domain.AssessorNumber
             ' Never rejects anything. It returns the stored value, which is empty if it was never
             ' set.
-            Dim AssessorNumber As New ConversionStorage.Domain.AssessorNumber With {.AssessorNumber = sAssessorNumber}
+            Dim AssessorNumber As New ConversionStorage.Domain.AssessorNumber With {.DocID = iDocID, .AssessorNumber = sAssessorNumber}
             Return AssessorNumber
         End Function
     End Class
@@ -265,7 +265,7 @@ End Module
                     logs.Add(
                         New ConversionStorage.Domain.ConversionLog With {.DocNumber = logTemplate.DocNumber,
                         .ConversionSection = logTemplate.ConversionSection,
-                        .Type = GlobalEnums.LogType.Comment,
+                        .Type = GlobalEnums.LogType.Comment.ToString(),
                         .Comment = "Truncating City Name",
                         .Exception = "City Name value is longer than 50 characters, truncating this value",
                         .OriginalValue = CityName,

@@ -68,7 +68,7 @@ Partial Module modMain
                 End If
             Catch ex As Exception
                 validator.setRecordingDateTime(System.DateTime.MinValue, DEFAULT_DATE, logsList, log)
-                logsList.Add(CreateLogEntry(log, "Invalid Rec Date", Nothing, "01/01/1800", filedDateString, EventType.Invalid_Date))
+                logsList.Add(ConversionLogWriter.CreateLogEntry(log, "Invalid Rec Date", Nothing, "01/01/1800", filedDateString, EventType.Invalid_Date))
             End Try
 
             validator.setDocumentDate(GetDataFieldAsDate(dataReader, "DeathDate", logsList, log), logsList, log)

@@ -15,7 +15,7 @@ CREATE TABLE DocumentInstruments ([DocID] int, [InstrumentID] int)
 GO
 CREATE TABLE Parties ([PartyID] int IDENTITY(1,1) NOT NULL PRIMARY KEY, [DocID] int, [PartyType] int, [PartyName] varchar(100), [SortOrder] int)
 GO
-CREATE TABLE PartyAddresses ([PartyAddressID] int IDENTITY(1,1) NOT NULL PRIMARY KEY, [PartyID] int, [DocID] int, [Address1] varchar(100), [Address2] varchar(100))
+CREATE TABLE PartyAddresses ([PartyAddressID] int IDENTITY(1,1) NOT NULL PRIMARY KEY, [PartyID] int, [DocID] int, [DocNumber] varchar(50), [Address1] varchar(100), [Address2] varchar(100))
 GO
 CREATE TABLE Cities ([CityID] int IDENTITY(1,1) NOT NULL PRIMARY KEY, [CityName] varchar(50), [CityCode] varchar(20))
 GO

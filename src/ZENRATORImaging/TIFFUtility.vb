@@ -37,7 +37,7 @@ Public Class TIFFUtility
 
         If File.Exists(multiPageFile) Then
             Try
-                multiPageImage = CType(Bitmap.FromFile(multiPageFile), Bitmap)
+                multiPageImage = CType(Bitmap.FromStream(New MemoryStream(File.ReadAllBytes(multiPageFile))), Bitmap)
             Catch ex As Exception
                 My.Forms.frmMain.WriteLogEntry(docNumber & "> could not open file " & multiPageFile & ". Unable to convert image.")
             End Try
@@ -58,7 +58,11 @@ Public Class TIFFUtility
                         ' with the page number counted from 1.
                         annHandler(multiPageImage, docNumber, imageCounter)
                     End If
-                    multiPageImage.Save(destinationPath & newDocNumber, tiffEncoder, eParams)
+                    ' A one-frame copy saved through a stream: libgdiplus (Mono) saves every frame of
+                    ' multiPageImage and takes a "\" in a path literally.
+                    Using pageStream As New FileStream(destinationPath & newDocNumber, FileMode.Create), page As Bitmap = multiPageImage.Clone(New Rectangle(0, 0, multiPageImage.Width, multiPageImage.Height), multiPageImage.PixelFormat)
+                        page.Save(pageStream, tiffEncoder, eParams)
+                    End Using
                 Next
                 multiPageImage.Dispose()
 
@@ -88,7 +92,7 @@ Public Class TIFFUtility
 
         If File.Exists(multiPageFile) Then
             Try
-                multiPageImage = CType(Bitmap.FromFile(multiPageFile), Bitmap)
+                multiPageImage = CType(Bitmap.FromStream(New MemoryStream(File.ReadAllBytes(multiPageFile))), Bitmap)
             Catch ex As Exception
                 My.Forms.frmMain.WriteLogEntry(docNumber & "> could not open file " & multiPageFile & ". Unable to convert image.")
             End Try
@@ -103,7 +107,11 @@ Public Class TIFFUtility
                     ' the annotating overload uses a hyphen.
                     newDocNumber = docNumber & "_" & imageCounter.ToString.PadLeft(4, "0"c) & ".tif"
                     multiPageImage.SelectActiveFrame(FrameDimension.Page, imageCounter - 1)
-                    multiPageImage.Save(destinationPath & newDocNumber, tiffEncoder, eParams)
+                    ' A one-frame copy saved through a stream: libgdiplus (Mono) saves every frame of
+                    ' multiPageImage and takes a "\" in a path literally.
+                    Using pageStream As New FileStream(destinationPath & newDocNumber, FileMode.Create), page As Bitmap = multiPageImage.Clone(New Rectangle(0, 0, multiPageImage.Width, multiPageImage.Height), multiPageImage.PixelFormat)
+                        page.Save(pageStream, tiffEncoder, eParams)
+                    End Using
                 Next
                 multiPageImage.Dispose()
 
