@@ -43,5 +43,5 @@ INSERT INTO Departments (DeptName) VALUES ('MARRIAGE')
 GO
 INSERT INTO Departments (DeptName) VALUES ('MARRIAGE APPLICATIONS')
 GO
-INSERT INTO Options (OptionKey, OptionValue) VALUES ('resource_path', 'Resources')
+INSERT INTO Options (OptionKey, OptionValue) VALUES ('resource_path', '/var/tmp/EvteNia')
 GO
