@@ -216,7 +216,7 @@ Partial Public Class frmMain
         ' With the text driver, dbq points at a folder and each text or csv file in it is read as
         ' a table. The driver name has to match the one installed in ODBC on this machine.
         odbcConn.ConnectionString = "Driver={Microsoft Text-Treiber (*.txt; *.csv)};dbq=" & sourceFilesPath
-        Dim srcOLEConn As New OleDbConnection
+        Dim srcOLEConn As OleDbConnection = Nothing ' never opened; Mono cannot create an OleDbConnection (its constructor throws)
         Dim srcOLEConnString As String = "Provider=SQLOLEDB.1;Persist Security Info=False;Integrated Security=SSPI;Initial Catalog=[database];Data Source=[server];"
         Dim srcConn As Object
         Dim stat As Status

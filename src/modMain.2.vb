@@ -382,19 +382,20 @@ Partial Module modMain
 
         Dim itemCount As Integer = datTable.Rows.Count
         Dim status As New Status(itemCount)
+        Dim logs As New List(Of ConversionLog)
 
         If frmMain.radDb.Checked Then
             dataReader = myCommand.executeReader
             While dataReader.Read() And Not frmMain.CheckBoxCancel.Checked
                 status.incrementCount()
-                ProcessCustomers(dataReader, sqlDestConnection, status, Nothing)
+                ProcessCustomers(dataReader, sqlDestConnection, status, logs)
             End While
             dataReader.Close()
         Else
             dataReader = myCommand.executeReader
             While dataReader.Read() And Not frmMain.CheckBoxCancel.Checked
                 status.incrementCount()
-                ProcessCustomers(dataReader, sqlDestConnection, status, Nothing)
+                ProcessCustomers(dataReader, sqlDestConnection, status, logs)
             End While
             dataReader.Close()
         End If

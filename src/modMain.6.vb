@@ -120,7 +120,7 @@ Partial Module modMain
                 documentInstrument = dictWorkingData.ValidateDocInstrument(documentID)
                 ConversionStorage.DataController.DocumentInstruments.StoreDocumentInstrument(documentInstrument)
 
-                ProcessFBNBusName(dataReader, sqlDestConnection, status, logsList)
+                ProcessFBNBusName(dataReader, sqlDestConnection, status, New List(Of ConversionStorage.Domain.ConversionLog))
 
                 GlobalMethods.InsertEventLogs(sqlDestConnection, documentID, logEntry.DocNumber, 1, 0)
             End If

@@ -113,7 +113,7 @@ Partial Module modMain
                 ConversionStorage.DataController.ConversionKeyProvider.StoreConversionKey(key)
 
                 Dim instDoc As ConversionStorage.Domain.DocumentInstrument = documentsValidator.ValidateDocInstrument(newDocID)
-                ProcessLegalDescription(newDocID, GetDataField(dataReader, "LegalDesc1"), sqlDestConnection, status, logsList)
+                ProcessLegalDescription(newDocID, GetDataField(dataReader, "LegalDesc1"), sqlDestConnection, status, New List(Of ConversionStorage.Domain.ConversionLog))
                 ConversionStorage.DataController.DocumentInstruments.StoreDocumentInstrument(instDoc)
                 InsertEventLogs(sqlDestConnection, newDocID, newRef.DocNumber, 1, 0)
             End If

@@ -138,7 +138,7 @@ Partial Module modMain
                 docId = GetNewRecordID(sqlDestConnection, "Documents")
                 Dim DocumentInstrument As DocumentInstrument = validator.ValidateDocInstrument(docId)
                 DocumentInstruments.StoreDocumentInstrument(DocumentInstrument)
-                ProcessBurialParties(docId, docNumber, dataReader, sqlDestConnection, status, logsList)
+                ProcessBurialParties(docId, docNumber, dataReader, sqlDestConnection, status, New List(Of ConversionLog))
                 InsertEventLogs(sqlDestConnection, docId, log.DocNumber, 1, 0)
             End If
             ' The caller's list is flushed and cleared per document, so each record's logs carry

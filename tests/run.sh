@@ -5,7 +5,7 @@
 set -o pipefail
 root=$(cd "$(dirname "$0")/.." && pwd)
 cd "$root" || exit 1
-source stubs/start.sh >/dev/null || exit 1
+source stubs/start.sh "" >/dev/null || exit 1
 dotnet build tests/EvteNia.Tests/EvteNia.Tests.vbproj 2>&1 | grep -E " error |Error\(s\)|Warn" | sort -u
 [ "${PIPESTATUS[0]}" = 0 ] || { echo "0 passed, 1 failed"; exit 1; }
 runner=$(ls ~/.nuget/packages/xunit.runner.console/2.9.3/tools/net472/xunit.console.exe)
