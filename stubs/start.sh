@@ -34,7 +34,9 @@ evtenia_start() {
     if ! mysqladmin ping >/dev/null 2>&1; then
         mkdir -p /run/mysqld && chown mysql:mysql /run/mysqld
         [ -d /var/lib/mysql/mysql ] || mariadb-install-db --user=mysql >/dev/null || return 1
-        (setsid mysqld_safe --user=root --lower-case-table-names=1 --log-error=/tmp/mariadb.err >/tmp/mysqld_safe.log 2>&1 &)
+        # Started without the caller's open files beyond 0-2 (e.g. the test lock flock holds), so
+        # the servers do not keep that lock after the caller ends.
+        (for fd in $(ls /proc/$BASHPID/fd); do [ "$fd" -gt 2 ] && eval "exec $fd>&-"; done; setsid mysqld_safe --user=root --lower-case-table-names=1 --log-error=/tmp/mariadb.err >/tmp/mysqld_safe.log 2>&1 &)
         for i in $(seq 1 60); do mysqladmin ping >/dev/null 2>&1 && break; sleep 0.5; done
         mysqladmin ping >/dev/null 2>&1 || { echo "MariaDB did not start" >&2; return 1; }
     fi
@@ -42,6 +44,9 @@ evtenia_start() {
         echo "warning: MariaDB runs without lower_case_table_names=1 (stubs/stop.sh, then start again)" >&2
     # root signs in through the socket (ODBC connector, mysql client) or with an empty password (stand-in).
     mysql -e "ALTER USER root@localhost IDENTIFIED VIA unix_socket OR mysql_native_password USING PASSWORD('')" || return 1
+    # Each pooled SqlConnection of a client holds a stand-in session and so a MariaDB connection
+    # (SQL Server allows 32767); a test run with many databases needs more than MariaDB's 151.
+    mysql -e "SET GLOBAL max_connections = 1000" || return 1
 
     # The ODBC text driver name and the CONNECT engine (no folder: nothing mapped yet).
     "$stubs/map-text-folder.sh" || return 1
@@ -53,7 +58,7 @@ evtenia_start() {
             { tail -20 /tmp/sqlserver-standin-build.log >&2; return 1; }
     fi
     if ! (exec 3<>"/dev/tcp/127.0.0.1/$port") 2>/dev/null; then
-        (setsid mono "$exe" "$port" >>/tmp/sqlserver-standin.log 2>&1 & echo $! >/tmp/sqlserver-standin.pid)
+        (for fd in $(ls /proc/$BASHPID/fd); do [ "$fd" -gt 2 ] && eval "exec $fd>&-"; done; setsid mono "$exe" "$port" >>/tmp/sqlserver-standin.log 2>&1 & echo $! >/tmp/sqlserver-standin.pid)
         for i in $(seq 1 60); do (exec 3<>"/dev/tcp/127.0.0.1/$port") 2>/dev/null && break; sleep 0.5; done
         (exec 3<>"/dev/tcp/127.0.0.1/$port") 2>/dev/null || { echo "SQL Server stand-in did not start" >&2; return 1; }
     fi

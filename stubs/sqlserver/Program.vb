@@ -26,7 +26,7 @@ Public Module Program
         Dim port = If(args.Length > 0, args(0), If(Environment.GetEnvironmentVariable("SQLSERVER_STANDIN_PORT"), "1433"))
         _mariaDb = If(Environment.GetEnvironmentVariable("SQLSERVER_STANDIN_MARIADB"),
                       "Server=127.0.0.1;Port=3306;User ID=root;Password=;")
-        _mariaDb &= ";GuidFormat=None;ConvertZeroDateTime=True;NoBackslashEscapes=True"
+        _mariaDb &= ";GuidFormat=None;ConvertZeroDateTime=True;NoBackslashEscapes=True;Pooling=False" ' a pool per database would keep every ended session's connection open
         _schemaFile = If(Environment.GetEnvironmentVariable("SQLSERVER_STANDIN_SCHEMA"), FindSchema())
         Dim listener As New TcpListener(IPAddress.Loopback, CInt(port))
         listener.Start()
