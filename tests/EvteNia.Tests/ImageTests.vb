@@ -1,0 +1,138 @@
+Imports System.Drawing
+
+''' <summary>
+''' The two image sections: Split Images (every TIFF of the source image folder to
+''' name_NNNN.tif pages in the destination image folder) and Convert Images (the ImageData.txt
+''' index filed under resource_path\Images\dept\yyyy\MM\dd as doc-NNNN.tif, with Images rows).
+''' </summary>
+Public Class ImageTests
+
+    ''' <summary>
+    ''' An uncompressed 8-bit grey TIFF of 8 x 8 pixels, one page per grey value, the pages chained
+    ''' through their IFD offsets (libgdiplus writes no multi-page TIFF).
+    ''' </summary>
+    Public Shared Function Tiff(ParamArray greys() As Byte) As Byte()
+        Const size As Integer = 8
+        Using ms As New MemoryStream, w As New BinaryWriter(ms)
+            w.Write(New Byte() {&H49, &H49, 42, 0})
+            w.Write(8)
+            For p = 0 To greys.Length - 1
+                Dim pixels = CInt(ms.Position) + 2 + 9 * 12 + 4
+                w.Write(CShort(9))
+                ' Width, height, 8 bits, no compression, black is zero, strip offset, 1 sample,
+                ' rows per strip, strip bytes; offsets and byte counts are LONG (4), the rest SHORT (3).
+                Dim tags = {256, 257, 258, 259, 262, 273, 277, 278, 279}
+                Dim values = {size, size, 8, 1, 1, pixels, 1, size, size * size}
+                For i = 0 To tags.Length - 1
+                    w.Write(CShort(tags(i)))
+                    w.Write(CShort(If(tags(i) = 273 Or tags(i) = 279, 4, 3)))
+                    w.Write(1)
+                    w.Write(values(i))
+                Next
+                w.Write(If(p = greys.Length - 1, 0, pixels + size * size))
+                w.Write(Enumerable.Repeat(greys(p), size * size).ToArray())
+            Next
+            Return ms.ToArray()
+        End Using
+    End Function
+
+    ' Page count and the brightness of the first pixel of a TIFF file.
+    Private Function Pages(file As String) As Tuple(Of Integer, Single)
+        Using bmp As New Bitmap(New MemoryStream(IO.File.ReadAllBytes(file)))
+            Return Tuple.Create(bmp.GetFrameCount(Imaging.FrameDimension.Page), bmp.GetPixel(0, 0).GetBrightness())
+        End Using
+    End Function
+
+    ' Ticks the copy/move option and fills the image folders, runs the given sections, then puts
+    ' the form's defaults back.
+    Private Function RunImages(db As String, source As String, images As String, dest As String, optionName As String, ParamArray sections() As String) As List(Of String)
+        OnForm(Sub(f)
+                   f.txtSrcImages.Text = images
+                   f.txtDestImages.Text = dest
+                   CType(f.gbImageOptions.Controls(optionName), RadioButton).Checked = True
+               End Sub)
+        Try
+            Return RunConvert(db, source, sections)
+        Finally
+            OnForm(Sub(f)
+                       f.radCopySkip.Checked = True
+                       f.txtSrcImages.Text = ""
+                       f.txtDestImages.Text = ""
+                   End Sub)
+        End Try
+    End Function
+
+    <Fact>
+    Public Sub SplitImagesWritesOnePagePerFile()
+        Dim images = NewFolder(), dest = NewFolder()
+        File.WriteAllBytes(Path.Combine(images, "one.tif"), Tiff(0))
+        File.WriteAllBytes(Path.Combine(images, "three.tif"), Tiff(0, 255, 0))
+        RunImages(NewDatabase(), SourceFolder(), images, dest, "radMove", "chkSplitImages")
+
+        Assert.Equal({"one_0001.tif", "three_0001.tif", "three_0002.tif", "three_0003.tif"}, Directory.GetFiles(dest).Select(Function(n) Path.GetFileName(n)).OrderBy(Function(n) n).ToArray())
+        ' Each page file holds its own page of the original.
+        Assert.Equal({0.0F, 1.0F, 0.0F}, {1, 2, 3}.Select(Function(i) Pages(Path.Combine(dest, "three_000" & i & ".tif")).Item2).ToArray())
+        Assert.True({1, 2, 3}.All(Function(i) Pages(Path.Combine(dest, "three_000" & i & ".tif")).Item1 = 1))
+        ' Move takes the single-page file away; split pages never stay in the source folder.
+        Assert.DoesNotContain(Directory.GetFiles(images), Function(n) n.EndsWith("one.tif") Or n.Contains("_000"))
+    End Sub
+
+    <Fact>
+    Public Sub SplitImagesCopySkipKeepsSourceAndExistingPages()
+        Dim images = NewFolder(), dest = NewFolder()
+        Directory.CreateDirectory(Path.Combine(images, "Vol1"))
+        File.WriteAllBytes(Path.Combine(images, "Vol1", "one.tif"), Tiff(255))
+        File.WriteAllBytes(Path.Combine(images, "two.tif"), Tiff(255))
+        Directory.CreateDirectory(Path.Combine(dest, "Vol1"))
+        File.WriteAllText(Path.Combine(dest, "Vol1", "one_0001.tif"), "kept")
+        RunImages(NewDatabase(), SourceFolder(), images, dest, "radCopySkip", "chkSplitImages")
+
+        ' Subfolders keep their place; an existing page is not overwritten; sources stay.
+        Assert.Equal("kept", File.ReadAllText(Path.Combine(dest, "Vol1", "one_0001.tif")))
+        Assert.Equal(1, Pages(Path.Combine(dest, "two_0001.tif")).Item1)
+        Assert.True(File.Exists(Path.Combine(images, "Vol1", "one.tif")) And File.Exists(Path.Combine(images, "two.tif")))
+    End Sub
+
+    <Fact>
+    Public Sub ConvertImagesFilesPagesOfConvertedDocuments()
+        Dim db = NewDatabase(), images = NewFolder(), resources = NewFolder()
+        Rows(db, "UPDATE Options SET OptionValue = @p0 WHERE OptionKey = @p1", resources, "resource_path")
+        Directory.CreateDirectory(Path.Combine(images, "Real Property"))
+        File.WriteAllBytes(Path.Combine(images, "Real Property", "a.tif"), Tiff(0))
+        File.WriteAllBytes(Path.Combine(images, "Real Property", "b.tif"), Tiff(255, 0, 255))
+        Dim source = SourceFolder("deeds.csv", "DocNum,Module,DocType,FileDate" & vbLf & "2020-0001,REC,WD,03/04/2020" & vbLf & "2020-0002,REC,WD,03/04/2020" & vbLf,
+                                  "ImageData.txt", "DocNum,DocType,DocDesc,ImageSubPath,ImageFiles" & vbLf & "2020-0001,WD,DEED,Real Property,a.tif;b.tif" & vbLf & "2020-0002,WD,DEED,Real Property," & vbLf)
+        RunImages(db, source, images, "", "radCopySkip", "chkRecDocs", "chkImages")
+
+        Dim docID = Scalar(db, "SELECT DocID FROM Documents WHERE DocNumber = @p0", "2020-0001")
+        Dim stored = Rows(db, "SELECT PageNumber, FileName, RelativePath FROM Images WHERE DocID = @p0 ORDER BY PageNumber", docID)
+        Assert.Equal({"1 2020-0001-0001.tif", "2 2020-0001-0002.tif", "3 2020-0001-0003.tif", "4 2020-0001-0004.tif"}, stored.Rows.Cast(Of DataRow)().Select(Function(r) r(0) & " " & r(1)).ToArray())
+        Assert.True(stored.Rows.Cast(Of DataRow)().All(Function(r) CStr(r(2)) = "RECORDER\2020\03\04"))
+        Assert.Equal(4, CInt(Scalar(db, "SELECT Pages FROM Documents WHERE DocID = @p0", docID)))
+        ' The single page first, then the three pages of b.tif in order, each a file of its own.
+        Dim folder = Path.Combine(resources, "Images", "RECORDER", "2020", "03", "04")
+        Assert.Equal({0.0F, 1.0F, 0.0F, 1.0F}, {1, 2, 3, 4}.Select(Function(i) Pages(Path.Combine(folder, "2020-0001-000" & i & ".tif")).Item2).ToArray())
+        Assert.Equal(4, Directory.GetFiles(folder).Length)
+        ' A document whose index row names no file gets no image; a copy leaves the sources.
+        Assert.Equal(0, CInt(Scalar(db, "SELECT COUNT(*) FROM Images WHERE DocID <> @p0", docID)))
+        Assert.True(File.Exists(Path.Combine(images, "Real Property", "a.tif")) And File.Exists(Path.Combine(images, "Real Property", "b.tif")))
+    End Sub
+
+    <Fact>
+    Public Sub ConvertImagesMovesSourcesAndSkipsMissingFilesAndRecDocPlats()
+        Dim db = NewDatabase(), images = NewFolder(), resources = NewFolder()
+        Rows(db, "UPDATE Options SET OptionValue = @p0 WHERE OptionKey = @p1", resources, "resource_path")
+        For Each name In {"a.tif", "c.tif"}
+            File.WriteAllBytes(Path.Combine(images, name), Tiff(0))
+        Next
+        File.WriteAllBytes(Path.Combine(images, "b.tif"), Tiff(255, 0))
+        Dim source = SourceFolder("deeds.csv", "DocNum,Module,DocType,FileDate" & vbLf & "2020-0001,REC,WD,03/04/2020" & vbLf & "2020-0002,REC,WD,03/04/2020" & vbLf,
+                                  "ImageData.txt", "DocNum,DocType,DocDesc,ImageSubPath,ImageFiles" & vbLf & "2020-0001,WD,DEED,,a.tif;gone.tif;b.tif" & vbLf & "2020-0002,RECDOC,PLAT,,c.tif" & vbLf)
+        RunImages(db, source, images, "", "radMove", "chkRecDocs", "chkImages")
+
+        ' The missing file takes no page; the RECDOC plat row is skipped; Move leaves only c.tif.
+        Assert.Equal({"2020-0001 1", "2020-0001 2", "2020-0001 3"}, Rows(db, "SELECT d.DocNumber, i.PageNumber FROM Images i INNER JOIN Documents d ON d.DocID = i.DocID ORDER BY i.PageNumber").Rows.Cast(Of DataRow)().Select(Function(r) r(0) & " " & r(1)).ToArray())
+        Assert.Equal({"c.tif"}, Directory.GetFiles(images).Select(Function(n) Path.GetFileName(n)).ToArray())
+        Assert.Equal(3, Directory.GetFiles(Path.Combine(resources, "Images", "RECORDER", "2020", "03", "04")).Length)
+    End Sub
+End Class
