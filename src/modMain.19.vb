@@ -60,6 +60,7 @@ Partial Module modMain
 
             StoreDocumentWithKey(validator, docNumber, dept, DD_214_KEY, Trim(veteran), con, logs, log)
         Catch ex As Exception
+            StoreLogs(logs, 0)
             WriteConversionLog(0, log.DocNumber, String.Empty, militaryInstrumentTypeCode, ex.Message, If(ex.InnerException IsNot Nothing, ex.InnerException.ToString, String.Empty), "Exception occurred creating DD-214 document record", ConversionSections.Documents.ToString, EventType.Exception.ToString)
         End Try
     End Sub
@@ -167,8 +168,8 @@ Partial Module modMain
     ''' <summary>
     ''' One lis penden or plat row as a real-estate document (department 1), keyed under
     ''' attachmentKey by its cleaned sDocNumberField value. Instrument: the row's code, else the
-    ''' deed row's, else defaultInstCode. When the row has no filed date, the filed date, time and
-    ''' document date come from the deed row (deedRow may be Nothing).
+    ''' deed row's, else defaultInstCode. When the row has no filed date, the filed date and time
+    ''' come from the deed row, and so does a document date the row lacks (deedRow may be Nothing).
     ''' </summary>
     Private Sub ProcessSourceDocumentRecord(row As Object, deedRow As Object, con As SqlConnection, status As Status, logs As List(Of ConversionLog), attachmentKey As String, defaultInstCode As String)
         Dim validator As New DocumentsValidator
@@ -193,12 +194,13 @@ Partial Module modMain
 
             Dim dateRow As Object = If(String.IsNullOrEmpty(GetDataField(row, filedDateField)) AndAlso deedRow IsNot Nothing, deedRow, row)
             SetRecordingDateTime(validator, GetDataField(dateRow, filedDateField), GetDataField(dateRow, recordTimeField), logs, log)
-            validator.setDocumentDate(GetDataFieldAsDate(dateRow, documentDateField, logs, log), logs, log)
+            validator.setDocumentDate(If(GetDataFieldAsDate(row, documentDateField, logs, log), GetDataFieldAsDate(deedRow, documentDateField, logs, log)), logs, log)
             validator.setCreateDateTime(GetDataFieldAsDateTime(row, createDateTimeField, logs, log), logs, log)
             validator.setLastModDateTime(GetDataFieldAsDateTime(row, modifiedDateTimeField, logs, log), logs, log)
 
             StoreDocumentWithKey(validator, docNumber, 1, attachmentKey, String.Empty, con, logs, log)
         Catch ex As Exception
+            StoreLogs(logs, 0)
             WriteConversionLog(0, log.DocNumber, String.Empty, instCode, ex.Message, If(ex.InnerException IsNot Nothing, ex.InnerException.ToString, String.Empty), "Exception occurred creating " & attachmentKey & " document record", ConversionSections.Documents.ToString, EventType.Exception.ToString)
         End Try
     End Sub
@@ -269,9 +271,17 @@ Partial Module modMain
             End If
             InsertEventLogs(con, newDocID, log.DocNumber, EventType.Migrated, 0)
         End If
+        StoreLogs(logs, newDocID)
+    End Sub
+
+    ''' <summary>
+    ''' Stores the record's pending logs under docID and clears the list, so none is left for the
+    ''' next record (the callers share one list across rows).
+    ''' </summary>
+    Private Sub StoreLogs(logs As List(Of ConversionLog), docID As Integer)
         If logs.Any Then
             For Each l As ConversionLog In logs
-                l.DocID = newDocID
+                l.DocID = docID
             Next
             ConversionLogProvider.StoreConversionLogs(logs)
             logs.Clear()

@@ -209,6 +209,9 @@ Partial Module modMain
         Catch ex As Exception
             ' Exceptions are logged with document ID 0 because no ID is known at this point.
             WriteConversionLog(0, log.DocNumber, sDocType, instCode, ex.Message, If(ex.InnerException IsNot Nothing, ex.InnerException.ToString, String.Empty), "Exception occurred creating deed document record", GlobalMethods.ConversionSections.Documents.ToString(), GlobalMethods.EventType.Exception.ToString())
+            ' The record's entries are stored here too, or they would go out with the next record's ID.
+            ConversionLogProvider.StoreConversionLogs(logsList)
+            logsList.Clear()
         End Try
 
     End Sub
