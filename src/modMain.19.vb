@@ -225,6 +225,7 @@ Partial Module modMain
 
             StoreDocumentWithKey(validator, docNumber, dept, attachmentKey, GetDataField(reader, "Grantor").Replace(",", ""), con, logs, log)
         Catch ex As Exception
+            StoreLogs(logs, 0)
             WriteConversionLog(0, log.DocNumber, String.Empty, instCode, ex.Message, If(ex.InnerException IsNot Nothing, ex.InnerException.ToString, String.Empty), "Exception occurred creating scan file document record", ConversionSections.Documents.ToString, EventType.Exception.ToString)
         End Try
     End Sub

@@ -135,4 +135,37 @@ Public Class ImageTests
         Assert.Equal({"c.tif"}, Directory.GetFiles(images).Select(Function(n) Path.GetFileName(n)).ToArray())
         Assert.Equal(3, Directory.GetFiles(Path.Combine(resources, "Images", "RECORDER", "2020", "03", "04")).Length)
     End Sub
+
+    <Fact>
+    Public Sub ConvertImagesCreatesScanFileDocumentsForUnconvertedNumbers()
+        Dim db = NewDatabase(), images = NewFolder(), resources = NewFolder()
+        Rows(db, "UPDATE Options SET OptionValue = @p0 WHERE OptionKey = @p1", resources, "resource_path")
+        File.WriteAllBytes(Path.Combine(images, "f.tif"), Tiff(0))
+        File.WriteAllBytes(Path.Combine(images, "g.tif"), Tiff(0))
+        File.WriteAllBytes(Path.Combine(images, "r.tif"), Tiff(255, 0))
+        File.WriteAllBytes(Path.Combine(images, "p.tif"), Tiff(0))
+        Dim source = SourceFolder("ImageData.txt", "DocNum,DocType,DocDesc,ImageSubPath,ImageFiles,FileDate,Grantor" & vbLf &
+                                  "TX-12AB,FILEDDOC,LIEN,,f.tif,05/06/2021,""SMITH, JOHN""" & vbLf &
+                                  "123A,FILEDDOC,FBN,,g.tif,05/06/2021,ACME" & vbLf &
+                                  "R-7,RECDOC,DEED,,r.tif,07/08/2019,""DOE, JANE""" & vbLf &
+                                  "P-9,PLAT,PLAT,,p.tif,07/08/2019," & vbLf)
+        RunImages(db, source, images, "", "radCopySkip", "chkImages")
+
+        ' Filed documents take the number the image lookup rebuilds (letters stripped, each strip
+        ' padding the dash; FD- where no dash), the department LIENS; recorded ones their own
+        ' number, RECORDER, and the plat key for a PLAT type. Each has the row's Grantor.
+        Dim docs = Rows(db, "SELECT d.DocNumber, k.AttachmentID, p.DeptName, d.RecordingDate, d.Pages, COALESCE(g.PartyName, '') FROM Documents d " &
+                            "JOIN ConversionKey k ON k.DocID = d.DocID JOIN Departments p ON p.DeptID = d.DepartmentID " &
+                            "LEFT JOIN Parties g ON g.DocID = d.DocID AND g.PartyType = @p0 ORDER BY d.DocID", CInt(EvteNia.PartiesValidator.PartyType.Grantor))
+        Assert.Equal({"TX-0012|ScanFileFiledDoc|LIENS|2021-05-06|1|SMITH JOHN", "FD-123|ScanFileFiledDoc|LIENS|2021-05-06|1|ACME",
+                      "R-7|ScanFileRecDoc|RECORDER|2019-07-08|2|DOE JANE", "P-9|ScanFilePlat|RECORDER|2019-07-08|1|"},
+                     docs.Rows.Cast(Of DataRow)().Select(Function(r) String.Join("|", r(0), r(1), r(2), CDate(r(3)).ToString("yyyy-MM-dd"), r(4), r(5))).ToArray())
+        ' Their pages are filed under the stored numbers.
+        Assert.Equal({"TX-0012 1 TX-0012-0001.tif LIENS\2021\05\06", "FD-123 1 FD-123-0001.tif LIENS\2021\05\06",
+                      "R-7 1 R-7-0001.tif RECORDER\2019\07\08", "R-7 2 R-7-0002.tif RECORDER\2019\07\08", "P-9 1 P-9-0001.tif RECORDER\2019\07\08"},
+                     Rows(db, "SELECT d.DocNumber, i.PageNumber, i.FileName, i.RelativePath FROM Images i JOIN Documents d ON d.DocID = i.DocID ORDER BY i.DocID, i.PageNumber").
+                         Rows.Cast(Of DataRow)().Select(Function(r) String.Join(" ", r.ItemArray)).ToArray())
+        Assert.True(File.Exists(Path.Combine(resources, "Images", "LIENS", "2021", "05", "06", "TX-0012-0001.tif")))
+        Assert.Equal(1.0F, Pages(Path.Combine(resources, "Images", "RECORDER", "2019", "07", "08", "R-7-0001.tif")).Item2)
+    End Sub
 End Class
