@@ -75,23 +75,12 @@ Module ConversionReview
         Next
         cmd.Dispose()
 
-        Dim reportFile As String = GetReportFilePath(reportFolder, "ConversionReport.txt")
-        Using sw As New StreamWriter(reportFile, False)
-            WriteReportHeader(sw, "Conversion Report", con)
-            sw.WriteLine("Documents per department")
-            sw.WriteLine("Department" & vbTab & "Documents")
-            For Each line As String In docCounts
-                sw.WriteLine(line)
-            Next
-            sw.WriteLine("Total" & vbTab & totalDocs.ToString)
-            sw.WriteLine()
-            sw.WriteLine("Missing document numbers")
-            sw.WriteLine("Department" & vbTab & "DocNumber" & vbTab & "ExpectedNextDocNumber" & vbTab & "NextDocNumber")
-            For Each line As String In gapLines
-                sw.WriteLine(line)
-            Next
-            sw.WriteLine("Total gaps" & vbTab & gapLines.Count.ToString)
-        End Using
+        Dim lines As New List(Of String) From {"Documents per department", "Department" & vbTab & "Documents"}
+        lines.AddRange(docCounts)
+        lines.AddRange({"Total" & vbTab & totalDocs.ToString, "", "Missing document numbers", "Department" & vbTab & "DocNumber" & vbTab & "ExpectedNextDocNumber" & vbTab & "NextDocNumber"})
+        lines.AddRange(gapLines)
+        lines.Add("Total gaps" & vbTab & gapLines.Count.ToString)
+        Dim reportFile As String = WriteReport(reportFolder, "ConversionReport.txt", "Conversion Report", con, lines)
 
         status.UpdateMessage("Conversion report: " & totalDocs.ToString & " documents, " & gapLines.Count.ToString & " gaps, written to " & reportFile, True)
     End Sub
@@ -102,7 +91,7 @@ Module ConversionReview
     ''' department or instrument are counted under "(none)". The total is the number of documents.
     ''' </summary>
     Public Sub DoDocCountsReport(ByVal con As SqlConnection, ByVal reportFolder As String)
-        Dim lines As New List(Of String)
+        Dim lines As New List(Of String) From {"Department" & vbTab & "Instrument" & vbTab & "Documents"}
         Dim cmd As New SqlCommand
         cmd.Connection = con
         cmd.CommandText = "SELECT dp.DeptName, ins.Name, COUNT(*) AS DocCount FROM Documents doc LEFT JOIN Departments dp ON dp.DeptID = doc.DepartmentID LEFT JOIN DocumentInstruments di ON di.DocID = doc.DocID LEFT JOIN Instruments ins ON ins.InstrumentID = di.InstrumentID GROUP BY dp.DeptName, ins.Name ORDER BY dp.DeptName, ins.Name"
@@ -113,17 +102,9 @@ Module ConversionReview
         End Using
 
         cmd.CommandText = "SELECT COUNT(*) FROM Documents"
-        Dim totalDocs As Integer = CInt(cmd.ExecuteScalar())
+        lines.Add("Total documents" & vbTab & CInt(cmd.ExecuteScalar()).ToString)
         cmd.Dispose()
-
-        Using sw As New StreamWriter(GetReportFilePath(reportFolder, "DocCountReport.txt"), False)
-            WriteReportHeader(sw, "Document Count Report", con)
-            sw.WriteLine("Department" & vbTab & "Instrument" & vbTab & "Documents")
-            For Each line As String In lines
-                sw.WriteLine(line)
-            Next
-            sw.WriteLine("Total documents" & vbTab & totalDocs.ToString)
-        End Using
+        WriteReport(reportFolder, "DocCountReport.txt", "Document Count Report", con, lines)
     End Sub
 
     ''' <summary>
@@ -131,7 +112,7 @@ Module ConversionReview
     ''' MARRIAGE_APP_DEPT_NAME), written to MarriageLicenseReport.txt.
     ''' </summary>
     Public Sub DoMarriageLicenseBalanceReport(ByVal con As SqlConnection, ByVal reportFolder As String)
-        Dim lines As New List(Of String)
+        Dim lines As New List(Of String) From {"Department" & vbTab & "Documents"}
         Dim total As Integer = 0
         Dim cmd As New SqlCommand
         cmd.Connection = con
@@ -144,15 +125,8 @@ Module ConversionReview
             total += count
         Next
         cmd.Dispose()
-
-        Using sw As New StreamWriter(GetReportFilePath(reportFolder, "MarriageLicenseReport.txt"), False)
-            WriteReportHeader(sw, "Marriage License Balance Report", con)
-            sw.WriteLine("Department" & vbTab & "Documents")
-            For Each line As String In lines
-                sw.WriteLine(line)
-            Next
-            sw.WriteLine("Total" & vbTab & total.ToString)
-        End Using
+        lines.Add("Total" & vbTab & total.ToString)
+        WriteReport(reportFolder, "MarriageLicenseReport.txt", "Marriage License Balance Report", con, lines)
     End Sub
 
     ''' <summary>
@@ -160,7 +134,7 @@ Module ConversionReview
     ''' department, written to TitlesReport.txt.
     ''' </summary>
     Public Sub DoTitlesBalancingReport(ByVal con As SqlConnection, ByVal reportFolder As String)
-        Dim lines As New List(Of String)
+        Dim lines As New List(Of String) From {"Department" & vbTab & "Documents with a title number"}
         Dim total As Integer = 0
         Dim cmd As New SqlCommand
         cmd.Connection = con
@@ -173,15 +147,8 @@ Module ConversionReview
             End While
         End Using
         cmd.Dispose()
-
-        Using sw As New StreamWriter(GetReportFilePath(reportFolder, "TitlesReport.txt"), False)
-            WriteReportHeader(sw, "Titles Balancing Report", con)
-            sw.WriteLine("Department" & vbTab & "Documents with a title number")
-            For Each line As String In lines
-                sw.WriteLine(line)
-            Next
-            sw.WriteLine("Total" & vbTab & total.ToString)
-        End Using
+        lines.Add("Total" & vbTab & total.ToString)
+        WriteReport(reportFolder, "TitlesReport.txt", "Titles Balancing Report", con, lines)
     End Sub
 
     ''' <summary>
@@ -316,19 +283,20 @@ Module ConversionReview
     End Function
 
     ' Same trailing backslash rule as Convert's log folder: "C:\Logs" gives "C:\Logs\<fileName>".
-    Private Function GetReportFilePath(ByVal reportFolder As String, ByVal fileName As String) As String
+    ' The report file: title, database, time, a blank line, then the lines. Returns its path.
+    Private Function WriteReport(ByVal reportFolder As String, ByVal fileName As String, ByVal title As String, ByVal con As SqlConnection, ByVal lines As List(Of String)) As String
         If reportFolder.EndsWith("\") = False Then
             reportFolder = reportFolder & "\"
         End If
+        Using sw As New StreamWriter(reportFolder & fileName, False)
+            sw.WriteLine(title)
+            sw.WriteLine("Database" & vbTab & con.Database)
+            sw.WriteLine("Created" & vbTab & Now.ToShortDateString & " " & Now.ToLongTimeString)
+            sw.WriteLine()
+            lines.ForEach(AddressOf sw.WriteLine)
+        End Using
         Return reportFolder & fileName
     End Function
-
-    Private Sub WriteReportHeader(ByVal sw As StreamWriter, ByVal title As String, ByVal con As SqlConnection)
-        sw.WriteLine(title)
-        sw.WriteLine("Database" & vbTab & con.Database)
-        sw.WriteLine("Created" & vbTab & Now.ToShortDateString & " " & Now.ToLongTimeString)
-        sw.WriteLine()
-    End Sub
 
     Private Function GetNameOrNone(ByVal value As Object) As String
         If IsDBNull(value) OrElse String.IsNullOrEmpty(CStr(value)) Then
