@@ -1,14 +1,11 @@
 Imports ConversionStorage.Domain
 
 ''' <summary>
-''' Builds and stores ConversionLog entries. Its members are Shared; an instance only remembers
-''' the section it was created for.
+''' Builds and stores ConversionLog entries. Its members are Shared; callers that create an
+''' instance for a section still pass the section to each call.
 ''' </summary>
 Public Class ConversionLogWriter
-    Private mSection As ConversionSections
-
     Public Sub New(ByVal section As ConversionSections)
-        mSection = section
     End Sub
 
     ''' <summary>
@@ -29,16 +26,10 @@ Public Class ConversionLogWriter
 
     ''' <summary>Stores one exception entry at once (no list is passed).</summary>
     Public Shared Sub LogException(ByVal docID As Integer, ByVal docNumber As String, ByVal section As ConversionSections, ByVal comment As String, ByVal ex As Exception, ByVal type As EventType)
-        Dim log As New ConversionLog With {.DocID = docID,
-                                           .DocNumber = docNumber,
-                                           .ConversionSection = section.ToString(),
-                                           .Type = type.ToString(),
-                                           .Comment = comment,
-                                           .Exception = If(ex IsNot Nothing, ex.Message, String.Empty),
-                                           .InnerException = If(ex IsNot Nothing AndAlso ex.InnerException IsNot Nothing, ex.InnerException.ToString(), String.Empty),
-                                           .OriginalValue = String.Empty,
-                                           .NewValue = String.Empty}
-        ConversionStorage.DataController.ConversionLogProvider.StoreConversionLogs(New List(Of ConversionLog) From {log})
+        WriteConversionLog(docID, docNumber, String.Empty, String.Empty,
+                           If(ex IsNot Nothing, ex.Message, String.Empty),
+                           If(ex IsNot Nothing AndAlso ex.InnerException IsNot Nothing, ex.InnerException.ToString(), String.Empty),
+                           comment, section.ToString(), type.ToString())
     End Sub
 End Class
 

@@ -159,7 +159,6 @@ Module ConversionReview
     ''' </summary>
     Public Sub FindDocumentsWithoutImages(ByVal con As SqlConnection, ByVal status As Status)
         Dim logs As New List(Of Domain.ConversionLog)
-        Dim found As Integer = 0
         Dim cmd As New SqlCommand
         cmd.Connection = con
         cmd.CommandText = "SELECT doc.DocID, doc.DocNumber FROM Documents doc LEFT JOIN Images img ON img.DocID = doc.DocID WHERE img.DocID IS NULL ORDER BY doc.DocID"
@@ -183,18 +182,18 @@ Module ConversionReview
         End Using
         cmd.Dispose()
 
-        found = logs.Count
         If logs.Any Then
             DataController.ConversionLogProvider.StoreConversionLogs(logs)
-            logs.Clear()
         End If
-        status.UpdateMessage("Documents without images: " & found.ToString & " (logged in ConversionLog)", True)
+        status.UpdateMessage("Documents without images: " & logs.Count.ToString & " (logged in ConversionLog)", True)
     End Sub
 
     ''' <summary>
-    ''' The gaps in a list of document numbers, in order. Numbers are compared by their trailing
-    ''' digits among those with the same prefix (see IsDocNumberGap); numbers without trailing
-    ''' digits are skipped. Each gap is {DocNumber, ExpectedNextDocNumber, NextDocNumber}.
+    ''' The gaps in a list of document numbers, in order. Each number is split into the text before
+    ''' its trailing digits (the prefix) and their value; numbers without trailing digits are
+    ''' skipped. Two neighbours with the same prefix whose values are more than one apart make a
+    ''' gap {DocNumber, ExpectedNextDocNumber, NextDocNumber}; the expected number is the first
+    ''' value plus one, padded with zeros to its digit count ("2020-0099" gives "2020-0100").
     ''' Example: "2020-0001", "2020-0004", "2020-0005" gives one gap {"2020-0001", "2020-0002", "2020-0004"}.
     ''' </summary>
     Public Function FindDocNumberGaps(ByVal docNumbers As IEnumerable(Of String)) As List(Of String())
@@ -209,41 +208,13 @@ Module ConversionReview
         Next
         Dim sorted As List(Of Tuple(Of String, Long, String)) = numbered.OrderBy(Function(t) t.Item1, StringComparer.Ordinal).ThenBy(Function(t) t.Item2).ThenBy(Function(t) t.Item3, StringComparer.Ordinal).ToList()
         For i As Integer = 1 To sorted.Count - 1
-            If IsDocNumberGap(sorted(i - 1).Item3, sorted(i).Item3) Then
-                gaps.Add(New String() {sorted(i - 1).Item3, NextExpectedDocNumber(sorted(i - 1).Item3), sorted(i).Item3})
+            Dim previous As Tuple(Of String, Long, String) = sorted(i - 1), current As Tuple(Of String, Long, String) = sorted(i)
+            If current.Item1 = previous.Item1 AndAlso current.Item2 > previous.Item2 + 1 Then
+                Dim digitCount As Integer = previous.Item3.Trim.Length - previous.Item1.Length
+                gaps.Add(New String() {previous.Item3, previous.Item1 & (previous.Item2 + 1).ToString.PadLeft(digitCount, "0"c), current.Item3})
             End If
         Next
         Return gaps
-    End Function
-
-    ''' <summary>
-    ''' The gap rule for two neighbouring document numbers: True when both end in digits, the text
-    ''' before the digits (the prefix) is the same, and the next number is more than one above the
-    ''' first. "2020-0001" then "2020-0003" is a gap; "2020-0001" then "2020-0002" is not; a
-    ''' different prefix, a repeated number or a number without trailing digits is not.
-    ''' </summary>
-    Public Function IsDocNumberGap(ByVal docNumber As String, ByVal nextDocNumber As String) As Boolean
-        Dim prefix As String = String.Empty, nextPrefix As String = String.Empty
-        Dim number As Long = 0, nextNumber As Long = 0
-        If Not SplitDocNumber(docNumber, prefix, number) OrElse Not SplitDocNumber(nextDocNumber, nextPrefix, nextNumber) Then
-            Return False
-        End If
-        Return String.Equals(prefix, nextPrefix, StringComparison.Ordinal) AndAlso nextNumber > number + 1
-    End Function
-
-    ''' <summary>
-    ''' The number expected after docNumber: same prefix, trailing number plus one, padded with
-    ''' zeros to the same digit count. "2020-0001" gives "2020-0002", "2020-0099" gives
-    ''' "2020-0100", "9" gives "10"; a number without trailing digits gives "".
-    ''' </summary>
-    Public Function NextExpectedDocNumber(ByVal docNumber As String) As String
-        Dim prefix As String = String.Empty
-        Dim number As Long = 0
-        If Not SplitDocNumber(docNumber, prefix, number) Then
-            Return String.Empty
-        End If
-        Dim digitCount As Integer = docNumber.Trim.Length - prefix.Length
-        Return prefix & (number + 1).ToString.PadLeft(digitCount, "0"c)
     End Function
 
     ''' <summary>
@@ -251,12 +222,9 @@ Module ConversionReview
     ''' of those digits: "2020-0001" gives prefix "2020-" and number 1. Returns False when the
     ''' number does not end in a digit (or its digits do not fit a Long).
     ''' </summary>
-    Public Function SplitDocNumber(ByVal docNumber As String, ByRef prefix As String, ByRef number As Long) As Boolean
+    Private Function SplitDocNumber(ByVal docNumber As String, ByRef prefix As String, ByRef number As Long) As Boolean
         prefix = String.Empty
         number = 0
-        If docNumber Is Nothing Then
-            Return False
-        End If
         Dim text As String = docNumber.Trim
         Dim digitStart As Integer = text.Length
         While digitStart > 0 AndAlso text(digitStart - 1) >= "0"c AndAlso text(digitStart - 1) <= "9"c

@@ -74,18 +74,7 @@ Public Class PartiesValidator
     End Sub
 
     Public Sub setSortOrder(ByVal SortOrder As Integer, ByVal logs As List(Of Domain.ConversionLog), ByVal log As Domain.ConversionLog)
-        ' Sort orders start at 1. A lower value is stored as 1 and logged.
-        If SortOrder < 1 And logs IsNot Nothing And log IsNot Nothing Then
-            logs.Add(
-                New Domain.ConversionLog With {.DocNumber = log.DocNumber,
-                .ConversionSection = log.ConversionSection,
-                .Type = GlobalEnums.LogType.Comment.ToString(),
-                .Comment = "Correcting Party Sort Order",
-                .Exception = "Party Sort Order is below 1, using 1",
-                .OriginalValue = SortOrder.ToString(),
-                .NewValue = "1"})
-        End If
-        iSortOrder = Math.Max(SortOrder, 1)
+        iSortOrder = SortOrder
     End Sub
 
     Public Sub setPartyType(ByVal Type As PartyType)

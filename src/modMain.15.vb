@@ -263,9 +263,9 @@ Partial Module modMain
                     ' Flushed so the entry naming this file is on disk before the image is opened.
                     GlobalMethods.mLogFileStreamWriter.Flush()
 
-                    ' The image is opened only to count its pages and is disposed at once, because
-                    ' Image.FromFile keeps the file locked until then. The split and the move
-                    ' below need it unlocked.
+                    ' The image is opened only to count its pages and is disposed at once. It is
+                    ' read from a copy in memory (Image.FromFile would keep the file locked), so the
+                    ' split and the move below find it unlocked.
                     Dim img As System.Drawing.Bitmap = CType(System.Drawing.Image.FromStream(New MemoryStream(File.ReadAllBytes(fileName))), System.Drawing.Bitmap)
                     Dim pgcount As Integer = img.GetFrameCount(Drawing.Imaging.FrameDimension.Page)
                     img.Dispose()

@@ -196,15 +196,15 @@ Partial Module modMain
                         ' New pages follow the document's existing ones. For example, a document
                         ' with 3 pages and a 4-frame TIFF gets pages 4 through 7.
                         Dim pg As Integer = GetDocPages(sqlDestConnection, result) + 1
-                        ' Image.FromFile keeps the file open until disposal. The bitmap must be
-                        ' disposed before the split reads the file and before the original is
-                        ' deleted.
+                        ' The bitmap was read from a copy in memory, so the file is not held
+                        ' open; it is disposed here, before the split reads the file and the
+                        ' original is deleted.
                         bmp.Dispose()
                         tifU.SplitMultiPageTiff(realSrcPath + filename, docNumber, pg, realSrcPath)
                         For j = pg To pg + (iNumFrames - 1)
-                            ' These names must match the per-frame files the split writes into
-                            ' realSrcPath. Page 12 gives "-0012.tif", and pages above 9999 get
-                            ' five digits.
+                            ' The name each page is stored under (the split's own files are
+                            ' named docNumber_NNNN.tif). Page 12 gives "-0012.tif", and pages above
+                            ' 9999 get five digits.
                             Dim imageFileName = docNumber + "-" + j.ToString.PadLeft(4, "0") + ".tif"
                             Dim validator As New ImagesValidator()
                             validator.setDocID(result)

@@ -16,7 +16,6 @@ Public Class Session
     Private ReadOnly _reader As TdsReader
     Private ReadOnly _writer As New TdsWriter()
     Private _db As MySqlConnection
-    Private _transaction As Long
 
     Public Sub New(client As TcpClient)
         _client = client
@@ -35,7 +34,6 @@ Public Class Session
                         _reader.SkipAllHeaders()
                         Execute(_reader.Ucs2((_reader.Data.Length - _reader.Pos) \ 2), Nothing)
                     Case &H3 : Rpc()
-                    Case &HE : Transaction()
                     Case &H6 : _writer.Done(&HFD, &H20, 0, 0) ' attention: the reply has already gone, acknowledge
                     Case Else : Exit Do                         ' -1 (client gone) or a message we do not know
                 End Select
@@ -91,34 +89,6 @@ Public Class Session
     Private Sub EndProcedure()
         _writer.U8(&H79) : _writer.I32(0)  ' RETURNSTATUS 0
         _writer.Done(&HFE, 0, 0, 0)        ' DONEPROC
-    End Sub
-
-    ''' <summary>Transaction manager request: 5 begin, 7 commit, 8 rollback.</summary>
-    Private Sub Transaction()
-        _reader.SkipAllHeaders()
-        Dim request = _reader.U16()
-        Dim descriptor = BitConverter.GetBytes(_transaction)
-        Try
-            Select Case request
-                Case 5
-                    RunText("START TRANSACTION")
-                    _transaction += 1
-                    _writer.EnvChange(8, BitConverter.GetBytes(_transaction), New Byte() {})
-                Case 7, 8
-                    RunText(If(request = 7, "COMMIT", "ROLLBACK"))
-                    _writer.EnvChange(If(request = 7, 9, 10), New Byte() {}, descriptor)
-            End Select
-            _writer.Done(&HFD, 0, 0, 0)
-        Catch ex As Exception
-            _writer.Error(3902, ex.Message)
-            _writer.Done(&HFD, 2, 0, 0)
-        End Try
-    End Sub
-
-    Private Sub RunText(sql As String)
-        Using cmd As New MySqlCommand(sql, _db)
-            cmd.ExecuteNonQuery()
-        End Using
     End Sub
 
     ''' <summary>Runs a batch (parameters Nothing) or an sp_executesql call statement by statement.
@@ -201,7 +171,7 @@ Public Class Session
             Case TypeCode.SByte, TypeCode.Byte, TypeCode.Int16, TypeCode.UInt16, TypeCode.Int32
                 Return ColumnKind.Int4
             Case TypeCode.UInt32, TypeCode.Int64, TypeCode.UInt64
-                ' MariaDB types COUNT(*) and LAST_INSERT_ID() BIGINT where SQL Server says int.
+                ' MariaDB types COUNT(*) BIGINT where SQL Server says int.
                 Dim fits = values.All(Function(v) Convert.ToDecimal(v) >= Integer.MinValue AndAlso Convert.ToDecimal(v) <= Integer.MaxValue)
                 Return If(fits, ColumnKind.Int4, ColumnKind.Int8)
             Case TypeCode.Single, TypeCode.Double

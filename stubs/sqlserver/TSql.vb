@@ -7,32 +7,24 @@ Public Module TSql
     Private Const Opts As RegexOptions = RegexOptions.IgnoreCase Or RegexOptions.Singleline
     ' String literals and comments: left as they are, and never split.
     Private ReadOnly Quoted As New Regex("'(?:[^']|'')*'|--[^\n]*|/\*.*?\*/", Opts)
-    ' The wrapper SqlDataAdapter puts around a command when it fetches key information.
-    Private ReadOnly BrowseSets As New Regex("\bSET\s+(FMTONLY|NO_BROWSETABLE)\s+(ON|OFF)\s*;?", Opts)
-    Private ReadOnly Top As New Regex("^(\s*SELECT\s+(?:DISTINCT\s+)?)TOP\s*(?:\(\s*([^)]+?)\s*\)|(\d+|@\w+))\s", Opts)
     Private ReadOnly DdlStatement As New Regex("^\s*(CREATE|ALTER)\b", Opts)
-    Private ReadOnly SchemaView As New Regex("\bINFORMATION_SCHEMA\.(TABLES|COLUMNS)\b(\s+(?:AS\s+)?(\w+))?", Opts)
-    Private ReadOnly NotAlias As New HashSet(Of String)(StringComparer.OrdinalIgnoreCase) From {
-        "WHERE", "ORDER", "GROUP", "HAVING", "JOIN", "INNER", "LEFT", "RIGHT", "CROSS", "ON", "UNION", "LIMIT"}
 
     ' Rewrites for every statement: (pattern, replacement).
     Private ReadOnly Common As (Regex, String)() = {
         (New Regex("\[([^\]]*)\]", Opts), "`$1`"),
-        (New Regex("\bGETDATE\s*\(\s*\)", Opts), "NOW(3)"),
-        (New Regex("\bISNULL\s*\(", Opts), "IFNULL("),
-        (New Regex("\bSCOPE_IDENTITY\s*\(\s*\)|@@IDENTITY\b", Opts), "LAST_INSERT_ID()")}
+        (New Regex("\bINFORMATION_SCHEMA\.TABLES\b", Opts), "(SELECT * FROM INFORMATION_SCHEMA.TABLES WHERE TABLE_SCHEMA = DATABASE()) AS T")} ' MariaDB's lists every database, SQL Server's the current one
 
     ' Rewrites for CREATE / ALTER statements only.
     Private ReadOnly Ddl As (Regex, String)() = {
         (New Regex("\bIDENTITY\s*\(\s*\d+\s*,\s*\d+\s*\)", Opts), "AUTO_INCREMENT"),
-        (New Regex("\b(NON)?CLUSTERED\b", Opts), ""),
+        (New Regex("\bCLUSTERED\b", Opts), ""),
         (New Regex("\bN?VARCHAR\s*\(\s*MAX\s*\)", Opts), "LONGTEXT"),
         (New Regex("\bDATETIME\b", Opts), "DATETIME(3)"),
         (New Regex("\bBIT\b", Opts), "TINYINT(1)"),
         (New Regex("(?<=[^,(\s])(\s+)CONSTRAINT\b", Opts), ",$1CONSTRAINT")}  ' a table constraint written without its comma
 
     ''' <summary>Splits a T-SQL batch into statements at semicolons and rewrites each for MariaDB.
-    ''' Empty statements (and the SET FMTONLY / NO_BROWSETABLE wrapper) are dropped.</summary>
+    ''' Empty statements are dropped.</summary>
     Public Function ToMariaDb(batch As String) As List(Of String)
         Dim statements As New List(Of String)
         Dim current As New StringBuilder()
@@ -51,20 +43,13 @@ Public Module TSql
             Next
         Next
         statements.Add(current.ToString())
-        Return statements.Select(Function(s) BrowseSets.Replace(s, "")).
-                          Where(Function(s) Quoted.Replace(s, "").Trim() <> "").
+        Return statements.Where(Function(s) Quoted.Replace(s, "").Trim() <> "").
                           Select(AddressOf Rewrite).ToList()
     End Function
 
     ''' <summary>Rewrites one statement.</summary>
     Public Function Rewrite(statement As String) As String
         Dim sql = statement.Trim()
-        Dim limit As String = Nothing
-        Dim m = Top.Match(sql)
-        If m.Success Then
-            limit = If(m.Groups(2).Success, m.Groups(2).Value, m.Groups(3).Value)
-            sql = m.Groups(1).Value & sql.Substring(m.Length)
-        End If
         Dim isDdl = DdlStatement.IsMatch(Quoted.Replace(sql, " "))
         Dim result As New StringBuilder()
         For Each part In Segments(sql)
@@ -73,7 +58,6 @@ Public Module TSql
                 For Each r In Common
                     text = r.Item1.Replace(text, r.Item2)
                 Next
-                text = SchemaView.Replace(text, AddressOf CurrentDatabaseOnly)
                 If isDdl Then
                     For Each r In Ddl
                         text = r.Item1.Replace(text, r.Item2)
@@ -82,16 +66,7 @@ Public Module TSql
             End If
             result.Append(text)
         Next
-        If limit IsNot Nothing Then result.Append(" LIMIT " & limit)
         Return result.ToString()
-    End Function
-
-    ''' <summary>INFORMATION_SCHEMA.TABLES/COLUMNS list every database in MariaDB; SQL Server's list the
-    ''' current one only. Keeps an alias given in the statement, or names the derived table T.</summary>
-    Private Function CurrentDatabaseOnly(m As Match) As String
-        Dim view = "(SELECT * FROM INFORMATION_SCHEMA." & m.Groups(1).Value & " WHERE TABLE_SCHEMA = DATABASE())"
-        If m.Groups(3).Success AndAlso Not NotAlias.Contains(m.Groups(3).Value) Then Return view & " AS " & m.Groups(3).Value
-        Return view & " AS T" & m.Groups(2).Value
     End Function
 
     ''' <summary>The text cut into (piece, isLiteralOrComment) in order.</summary>

@@ -65,22 +65,12 @@ Public Class TdsReader
         Return result
     End Function
 
-    ''' <summary>Little-endian unsigned integer of 1 to 8 bytes (the odd-sized date and time parts).</summary>
-    Public Function UInt(count As Integer) As Long
-        Dim value As Long = 0
-        For i = count - 1 To 0 Step -1
-            value = (value << 8) Or Data(Pos + i)
-        Next
-        Pos += count
-        Return value
-    End Function
-
     Public Function Ucs2(chars As Integer) As String
         Pos += chars * 2
         Return Encoding.Unicode.GetString(Data, Pos - chars * 2, chars * 2)
     End Function
 
-    ''' <summary>Skips ALL_HEADERS (its first DWORD is its total length), found before batches, RPCs and transaction requests.</summary>
+    ''' <summary>Skips ALL_HEADERS (its first DWORD is its total length), found before batches and RPCs.</summary>
     Public Sub SkipAllHeaders()
         Pos = BitConverter.ToInt32(Data, 0)
     End Sub
@@ -91,11 +81,12 @@ Public Class TdsReader
         Return Encoding.Unicode.GetString(Data, offset, chars * 2)
     End Function
 
-    ''' <summary>Reads one RPC parameter value after its TYPE_INFO; returns DBNull.Value for NULL.</summary>
+    ''' <summary>Reads one RPC parameter value after its TYPE_INFO; returns DBNull.Value for NULL. Only the
+    ''' types EvteNia's parameters are sent as: int, bit, datetime, decimal, varchar and nvarchar.</summary>
     Public Function ReadTypedValue() As Object
         Dim type = U8()
         Select Case type
-            Case &H26, &H6D, &H68, &H6F, &H24 ' INTN, FLTN, BITN, DATETIMN, GUID: max length, then length + bytes
+            Case &H26, &H68, &H6F ' INTN, BITN, DATETIMN: max length, then length + bytes
                 U8()
                 Dim length = U8()
                 If length = 0 Then Return DBNull.Value
@@ -106,17 +97,12 @@ Public Class TdsReader
                         If length = 2 Then Return BitConverter.ToInt16(bytes, 0)
                         If length = 4 Then Return BitConverter.ToInt32(bytes, 0)
                         Return BitConverter.ToInt64(bytes, 0)
-                    Case &H6D
-                        Dim bytes = Take(length)
-                        Return If(length = 4, CDbl(BitConverter.ToSingle(bytes, 0)), BitConverter.ToDouble(bytes, 0))
                     Case &H68
                         Return U8() <> 0
-                    Case &H6F
+                    Case Else
                         If length = 4 Then Return New DateTime(1900, 1, 1).AddDays(U16()).AddMinutes(U16())
                         Dim days = I32()
                         Return New DateTime(1900, 1, 1).AddDays(days).AddMilliseconds(Math.Round(CUInt(I32()) / 0.3))
-                    Case Else
-                        Return New Guid(Take(16))
                 End Select
             Case &H6A, &H6C ' DECIMALN, NUMERICN: length, precision, scale; value = sign + magnitude
                 U8() : U8()
@@ -127,9 +113,9 @@ Public Class TdsReader
                 Array.Copy(Take(length - 1), magnitude, length - 1)
                 Return New Decimal(BitConverter.ToInt32(magnitude, 0), BitConverter.ToInt32(magnitude, 4),
                                    BitConverter.ToInt32(magnitude, 8), Not positive, CByte(scale))
-            Case &HE7, &HEF, &HA7, &HAF, &HA5, &HAD ' N/VARCHAR, N/CHAR, VARBINARY, BINARY (maybe PLP)
+            Case &HE7, &HA7 ' NVARCHAR, VARCHAR (PLP when longer than 4000/8000)
                 Dim maxLength = U16()
-                If type <> &HA5 AndAlso type <> &HAD Then Take(5) ' collation
+                Take(5) ' collation
                 Dim bytes As Byte()
                 If maxLength = &HFFFF Then
                     Dim total = BitConverter.ToInt64(Data, Pos)
@@ -147,31 +133,8 @@ Public Class TdsReader
                     If length = &HFFFF Then Return DBNull.Value
                     bytes = Take(length)
                 End If
-                If type = &HE7 OrElse type = &HEF Then Return Encoding.Unicode.GetString(bytes)
-                If type = &HA7 OrElse type = &HAF Then Return Encoding.GetEncoding(1252).GetString(bytes)
-                Return bytes
-            Case &H63, &H23, &H22 ' NTEXT, TEXT, IMAGE (long statements come as NTEXT)
-                I32()
-                If type <> &H22 Then Take(5)
-                Dim length = I32()
-                If length = -1 Then Return DBNull.Value
-                If type = &H63 Then Return Ucs2(length \ 2)
-                If type = &H23 Then Return Encoding.GetEncoding(1252).GetString(Take(length))
-                Return Take(length)
-            Case &H28, &H29, &H2A, &H2B ' DATEN, TIMEN, DATETIME2N, DATETIMEOFFSETN
-                Dim scale = If(type = &H28, 0, U8())
-                Dim length = U8()
-                If length = 0 Then Return DBNull.Value
-                Dim time As New TimeSpan(0)
-                If type <> &H28 Then
-                    Dim timeLength = If(scale <= 2, 3, If(scale <= 4, 4, 5))
-                    time = New TimeSpan(UInt(timeLength) * CLng(10 ^ (7 - scale)))
-                End If
-                If type = &H29 Then Return time
-                Dim value = New DateTime(1, 1, 1).AddDays(UInt(3)).Add(time)
-                If type <> &H2B Then Return value
-                Dim offset = TimeSpan.FromMinutes(CShort(UInt(2) And &HFFFF))
-                Return New DateTimeOffset(value.Add(offset), offset)
+                If type = &HE7 Then Return Encoding.Unicode.GetString(bytes)
+                Return Encoding.GetEncoding(1252).GetString(bytes)
             Case Else
                 Throw New NotSupportedException("parameter type 0x" & Hex(type) & " is not supported by the stand-in")
         End Select
