@@ -35,27 +35,31 @@ Partial Public Class frmMain
         ' destination database.
         connString = Replace(Replace("Data Source=[server];Initial Catalog=[database];Integrated Security=SSPI;", "[database]", database), "[server]", server)
         deptConn.ConnectionString = connString
-        deptConn.Open()
-        cmd.Connection = deptConn
-        sql = "SELECT DeptName FROM Departments ORDER BY DeptName"
+        Try
+            deptConn.Open()
+            cmd.Connection = deptConn
+            sql = "SELECT DeptName FROM Departments ORDER BY DeptName"
 
-        cmd.CommandText = sql
+            cmd.CommandText = sql
 
-        dr = cmd.ExecuteReader()
+            dr = cmd.ExecuteReader()
 
-        Me.cboDepartments.Items.Clear()
-        ' The blank first entry lets the user choose no department, and the query returns the rest
-        ' already sorted by name.
-        Me.cboDepartments.Items.Add("")
+            Me.cboDepartments.Items.Clear()
+            ' The blank first entry lets the user choose no department, and the query returns the rest
+            ' already sorted by name.
+            Me.cboDepartments.Items.Add("")
 
-        Do While dr.Read()
-            ' Joining with "" turns a null DeptName into an empty entry instead of raising an
-            ' error.
-            Me.cboDepartments.Items.Add(dr.Item("DeptName" & "") & "")
+            Do While dr.Read()
+                ' Joining with "" turns a null DeptName into an empty entry instead of raising an
+                ' error.
+                Me.cboDepartments.Items.Add(dr.Item("DeptName" & "") & "")
 
-        Loop
+            Loop
 
-        dr.Close()
+            dr.Close()
+        Finally
+            deptConn.Close()
+        End Try
 
     End Sub
 
@@ -178,7 +182,8 @@ Partial Public Class frmMain
     ''' <summary>
     ''' Runs every ticked section on the calling thread, in the fixed order below, against one
     ''' destination SQL connection and one ODBC text-file connection. Nothing here catches an
-    ''' exception, so a failing step ends the run with the log file and connections still open.
+    ''' exception: a failing step ends the run, and the Finally still closes the log file and the
+    ''' connections and restores the cursor and form.
     ''' </summary>
     Public Sub Convert()
 
@@ -220,292 +225,296 @@ Partial Public Class frmMain
         Dim srcOLEConnString As String = "Provider=SQLOLEDB.1;Persist Security Info=False;Integrated Security=SSPI;Initial Catalog=[database];Data Source=[server];"
         Dim srcConn As Object
         Dim stat As Status
+        Try
+
+            'Destination Database setup
+            '-----------------Key Code- Lookup table added to the key table
+            If Not HasConversionTable(destConn, "ConversionKey") Then
+                Dim sSql As String = String.Empty
+
+                Dim kCmd As New SqlCommand
+                kCmd.Connection = destConn
+                sSql = "CREATE TABLE ConversionKey ([DocID] int, [DocumentID] varchar(50), [Department] varchar(50), [AttachmentID] varchar(50))"
+
+                kCmd.CommandText = sSql
+                kCmd.ExecuteNonQuery()
+
+                'index on doc id cause it needs to go fast!!
+                sSql = "CREATE INDEX idxID ON ConversionKey (DocumentID, DocID)"
+                kCmd.CommandText = sSql
+                kCmd.ExecuteNonQuery()
+            End If
+            '-----------------End Key Code
+
+            If Not HasConversionTable(destConn, "ConversionLog") Then
+                Dim sSql As String = String.Empty
+
+                Dim cCmd As New SqlCommand()
+                cCmd.Connection = destConn
+                'CREATE THE LOG TABLE
+                sSql = "CREATE TABLE ConversionLog ([DocNumber] varchar(50), [ConversionSection] varchar(50), [Type] varchar(50), [EventTime] DateTime, [ActionTaken] varchar(50), [Corrected] bit, [Comment] varchar(255), [OriginalValue] varchar(MAX), [NewValue] varchar(MAX), [Exception] varchar(MAX), [InnerException] varchar(MAX), [DocID] int,[LogId] int IDENTITY(1,1) NOT NULL,  CONSTRAINT [PK_ConversionLog] PRIMARY KEY CLUSTERED ([LogId] ASC))"
+                cCmd.CommandText = sSql
+                cCmd.ExecuteNonQuery()
+
+                'index on doc id cause it needs to go fast!!
+                sSql = "CREATE INDEX idxID ON ConversionLog (DocID, DocNumber)"
+                cCmd.CommandText = sSql
+                cCmd.ExecuteNonQuery()
+                ' This runs only when the log table is first created, so later runs never set the
+                ' option again.
+                SetOption("conversion_data_enabled", "yes", destConn, Nothing)
+                cCmd.Dispose()
+            End If
+
+            If Not HasConversionTable(destConn, "ConvReviewMissingDocsDB") Then
+                Dim cmdString As String = String.Empty
+
+                Dim createCmd As New SqlCommand
+                createCmd.Connection = destConn
+                cmdString = "CREATE TABLE ConvReviewMissingDocsDB ([ID] int IDENTITY(1,1) NOT NULL, [DocNumber] varchar(20), [ExpectedNextDocNumber] varchar(20), [NextDocNumber] varchar(20), [Book] varchar(30), [Page] varchar(10), [VolCert] varchar(10), [DocID] int, [DepartmentID] int, [RecordingDate] datetime CONSTRAINT [PK_ConvReviewMissingDocsDB] PRIMARY KEY CLUSTERED([ID] ASC))"
+                createCmd.CommandText = cmdString
+                createCmd.ExecuteNonQuery()
+
+                'index on doc id cause it needs to go fast!!
+                cmdString = "CREATE INDEX idxID ON ConvReviewMissingDocsDB (DocID, DocNumber, RecordingDate)"
+                createCmd.CommandText = cmdString
+                createCmd.ExecuteNonQuery()
+                createCmd.Dispose()
+            End If
+
+
+            ' The cursor and form state are changed after the tracking tables exist and are reset in
+            ' the Finally at the end.
+            Me.Cursor = Cursors.WaitCursor
+            SetFormState(False)
+
+            ' Same trailing backslash rule as the source folder. For example, "C:\Logs" becomes
+            ' "C:\Logs\".
+            If sLogFolder.EndsWith("\") = False Then
+                sLogFolder = sLogFolder & "\"
+            End If
+
+            'Set up log file
+            mLogFileFileStream = New System.IO.FileStream(sLogFolder & txtProjectCounty.Text & "ConversionLog.txt", System.IO.FileMode.Create)
+            mLogFileStreamWriter = New System.IO.StreamWriter(mLogFileFileStream)
+
+            ' The event type enum names use underscores, and the Replace turns Start_Conversion into
+            ' "Start Conversion" for the table.
+            WriteConversionLog(0, String.Empty, String.Empty, String.Empty, String.Empty, String.Empty, "Begin conversion", GlobalMethods.ConversionSections.Conversion.ToString, GlobalMethods.EventType.Start_Conversion.ToString.Replace("_", " "))
+
+            WriteLogEntry("Begin conversion" & " [" & Now.ToShortDateString & " " & Now.ToLongTimeString & "]")
+
+            'create the src connection
+            srcConn = odbcConn
+            odbcConn.ConnectionString = "Driver={Microsoft Text-Treiber (*.txt; *.csv)};dbq=" & sourceFilesPath
+            odbcConn.Open()
+
+            ' Sections always run in this order whatever is ticked. Instruments, subdivisions and
+            ' customers come first, document sections come before the party, legal and related
+            ' sections, and images come last.
+            If chkInst.Checked Then
+                WriteConversionLog(0, "", "", "", "", "", "Converting Instruments", GlobalMethods.ConversionSections.Instruments.ToString, GlobalMethods.EventType.Start_Section.ToString.Replace("_", " "))
+                WriteLogEntry("Converting Instruments...")
+                ConvertInstruments(srcConn, destConn)
+                WriteConversionLog(0, "", "", "", "", "", "Finished Instruments", GlobalMethods.ConversionSections.Instruments.ToString, GlobalMethods.EventType.End_Section.ToString.Replace("_", " "))
+                WriteLogEntry("Finished Converting instruments...")
+            End If
+
+            If chkSubdiv.Checked Then
+                WriteConversionLog(0, "", "", "", "", "", "Converting Subdivisions", GlobalMethods.ConversionSections.Lookups.ToString, GlobalMethods.EventType.Start_Section.ToString.Replace("_", " "))
+                WriteLogEntry("Converting Subdivisions...")
+                ConvertSubdivisions(srcConn, destConn)
+                WriteConversionLog(0, "", "", "", "", "", "Finished Subdivisions", GlobalMethods.ConversionSections.Lookups.ToString, GlobalMethods.EventType.End_Section.ToString.Replace("_", " "))
+                WriteLogEntry("Finished Converting subdivisions...")
+            End If
 
-        'Destination Database setup
-        '-----------------Key Code- Lookup table added to the key table
-        If Not HasConversionTable(destConn, "ConversionKey") Then
-            Dim sSql As String = String.Empty
-
-            Dim kCmd As New SqlCommand
-            kCmd.Connection = destConn
-            sSql = "CREATE TABLE ConversionKey ([DocID] int, [DocumentID] varchar(50), [Department] varchar(50), [AttachmentID] varchar(50))"
-
-            kCmd.CommandText = sSql
-            kCmd.ExecuteNonQuery()
-
-            'index on doc id cause it needs to go fast!!
-            sSql = "CREATE INDEX idxID ON ConversionKey (DocumentID, DocID)"
-            kCmd.CommandText = sSql
-            kCmd.ExecuteNonQuery()
-        End If
-        '-----------------End Key Code
-
-        If Not HasConversionTable(destConn, "ConversionLog") Then
-            Dim sSql As String = String.Empty
-
-            Dim cCmd As New SqlCommand()
-            cCmd.Connection = destConn
-            'CREATE THE LOG TABLE
-            sSql = "CREATE TABLE ConversionLog ([DocNumber] varchar(50), [ConversionSection] varchar(50), [Type] varchar(50), [EventTime] DateTime, [ActionTaken] varchar(50), [Corrected] bit, [Comment] varchar(255), [OriginalValue] varchar(MAX), [NewValue] varchar(MAX), [Exception] varchar(MAX), [InnerException] varchar(MAX), [DocID] int,[LogId] int IDENTITY(1,1) NOT NULL,  CONSTRAINT [PK_ConversionLog] PRIMARY KEY CLUSTERED ([LogId] ASC))"
-            cCmd.CommandText = sSql
-            cCmd.ExecuteNonQuery()
-
-            'index on doc id cause it needs to go fast!!
-            sSql = "CREATE INDEX idxID ON ConversionLog (DocID, DocNumber)"
-            cCmd.CommandText = sSql
-            cCmd.ExecuteNonQuery()
-            ' This runs only when the log table is first created, so later runs never set the
-            ' option again.
-            SetOption("conversion_data_enabled", "yes", destConn, Nothing)
-            cCmd.Dispose()
-        End If
-
-        If Not HasConversionTable(destConn, "ConvReviewMissingDocsDB") Then
-            Dim cmdString As String = String.Empty
-
-            Dim createCmd As New SqlCommand
-            createCmd.Connection = destConn
-            cmdString = "CREATE TABLE ConvReviewMissingDocsDB ([ID] int IDENTITY(1,1) NOT NULL, [DocNumber] varchar(20), [ExpectedNextDocNumber] varchar(20), [NextDocNumber] varchar(20), [Book] varchar(30), [Page] varchar(10), [VolCert] varchar(10), [DocID] int, [DepartmentID] int, [RecordingDate] datetime CONSTRAINT [PK_ConvReviewMissingDocsDB] PRIMARY KEY CLUSTERED([ID] ASC))"
-            createCmd.CommandText = cmdString
-            createCmd.ExecuteNonQuery()
-
-            'index on doc id cause it needs to go fast!!
-            cmdString = "CREATE INDEX idxID ON ConvReviewMissingDocsDB (DocID, DocNumber, RecordingDate)"
-            createCmd.CommandText = cmdString
-            createCmd.ExecuteNonQuery()
-            createCmd.Dispose()
-        End If
-
-
-        ' The cursor and form state are changed after the tracking tables exist and are reset only
-        ' at the very end.
-        Me.Cursor = Cursors.WaitCursor
-        SetFormState(False)
-
-        ' Same trailing backslash rule as the source folder. For example, "C:\Logs" becomes
-        ' "C:\Logs\".
-        If sLogFolder.EndsWith("\") = False Then
-            sLogFolder = sLogFolder & "\"
-        End If
-
-        'Set up log file
-        mLogFileFileStream = New System.IO.FileStream(sLogFolder & txtProjectCounty.Text & "ConversionLog.txt", System.IO.FileMode.Create)
-        mLogFileStreamWriter = New System.IO.StreamWriter(mLogFileFileStream)
-
-        ' The event type enum names use underscores, and the Replace turns Start_Conversion into
-        ' "Start Conversion" for the table.
-        WriteConversionLog(0, String.Empty, String.Empty, String.Empty, String.Empty, String.Empty, "Begin conversion", GlobalMethods.ConversionSections.Conversion.ToString, GlobalMethods.EventType.Start_Conversion.ToString.Replace("_", " "))
-
-        WriteLogEntry("Begin conversion" & " [" & Now.ToShortDateString & " " & Now.ToLongTimeString & "]")
-
-        'create the src connection
-        srcConn = odbcConn
-        odbcConn.ConnectionString = "Driver={Microsoft Text-Treiber (*.txt; *.csv)};dbq=" & sourceFilesPath
-        odbcConn.Open()
-
-        ' Sections always run in this order whatever is ticked. Instruments, subdivisions and
-        ' customers come first, document sections come before the party, legal and related
-        ' sections, and images come last.
-        If chkInst.Checked Then
-            WriteConversionLog(0, "", "", "", "", "", "Converting Instruments", GlobalMethods.ConversionSections.Instruments.ToString, GlobalMethods.EventType.Start_Section.ToString.Replace("_", " "))
-            WriteLogEntry("Converting Instruments...")
-            ConvertInstruments(srcConn, destConn)
-            WriteConversionLog(0, "", "", "", "", "", "Finished Instruments", GlobalMethods.ConversionSections.Instruments.ToString, GlobalMethods.EventType.End_Section.ToString.Replace("_", " "))
-            WriteLogEntry("Finished Converting instruments...")
-        End If
-
-        If chkSubdiv.Checked Then
-            WriteConversionLog(0, "", "", "", "", "", "Converting Subdivisions", GlobalMethods.ConversionSections.Lookups.ToString, GlobalMethods.EventType.Start_Section.ToString.Replace("_", " "))
-            WriteLogEntry("Converting Subdivisions...")
-            ConvertSubdivisions(srcConn, destConn)
-            WriteConversionLog(0, "", "", "", "", "", "Finished Subdivisions", GlobalMethods.ConversionSections.Lookups.ToString, GlobalMethods.EventType.End_Section.ToString.Replace("_", " "))
-            WriteLogEntry("Finished Converting subdivisions...")
-        End If
+            If chkCust.Checked Then
+                WriteConversionLog(0, "", "", "", "", "", "Converting Customers", GlobalMethods.ConversionSections.Lookups.ToString, GlobalMethods.EventType.Start_Section.ToString.Replace("_", " "))
+                WriteLogEntry("Converting Customers...")
+                ConvertCustomers(srcConn, destConn)
+                WriteConversionLog(0, "", "", "", "", "", "Finished Customers", GlobalMethods.ConversionSections.Lookups.ToString, GlobalMethods.EventType.End_Section.ToString.Replace("_", " "))
+                WriteLogEntry("Finished Converting Customers...")
+            End If
 
-        If chkCust.Checked Then
-            WriteConversionLog(0, "", "", "", "", "", "Converting Customers", GlobalMethods.ConversionSections.Lookups.ToString, GlobalMethods.EventType.Start_Section.ToString.Replace("_", " "))
-            WriteLogEntry("Converting Customers...")
-            ConvertCustomers(srcConn, destConn)
-            WriteConversionLog(0, "", "", "", "", "", "Finished Customers", GlobalMethods.ConversionSections.Lookups.ToString, GlobalMethods.EventType.End_Section.ToString.Replace("_", " "))
-            WriteLogEntry("Finished Converting Customers...")
-        End If
+            If chkDD214Docs.Checked Then
+                WriteConversionLog(0, "", "", "", "", "", "Converting DD-214 Documents", GlobalMethods.ConversionSections.Documents.ToString, GlobalMethods.EventType.Start_Section.ToString.Replace("_", " "))
+                WriteLogEntry("Converting DD-214 Documents and Parties...")
+                ConvertDD214Documents(srcConn, destConn)
+                WriteConversionLog(0, "", "", "", "", "", "Finished DD-214 Documents", GlobalMethods.ConversionSections.Documents.ToString, GlobalMethods.EventType.End_Section.ToString.Replace("_", " "))
+            End If
 
-        If chkDD214Docs.Checked Then
-            WriteConversionLog(0, "", "", "", "", "", "Converting DD-214 Documents", GlobalMethods.ConversionSections.Documents.ToString, GlobalMethods.EventType.Start_Section.ToString.Replace("_", " "))
-            WriteLogEntry("Converting DD-214 Documents and Parties...")
-            ConvertDD214Documents(srcConn, destConn)
-            WriteConversionLog(0, "", "", "", "", "", "Finished DD-214 Documents", GlobalMethods.ConversionSections.Documents.ToString, GlobalMethods.EventType.End_Section.ToString.Replace("_", " "))
-        End If
+            If chkRecDocs.Checked Then
+                WriteConversionLog(0, "", "", "", "", "", "Converting Recorded Documents", GlobalMethods.ConversionSections.Documents.ToString, GlobalMethods.EventType.Start_Section.ToString.Replace("_", " "))
+                WriteLogEntry("Converting Deed Documents...")
+                ConvertDeedDocuments(srcConn, destConn)
 
-        If chkRecDocs.Checked Then
-            WriteConversionLog(0, "", "", "", "", "", "Converting Recorded Documents", GlobalMethods.ConversionSections.Documents.ToString, GlobalMethods.EventType.Start_Section.ToString.Replace("_", " "))
-            WriteLogEntry("Converting Deed Documents...")
-            ConvertDeedDocuments(srcConn, destConn)
+                WriteConversionLog(0, "", "", "", "", "", "Finished Recorded Documents", GlobalMethods.ConversionSections.Documents.ToString, GlobalMethods.EventType.End_Section.ToString.Replace("_", " "))
+            End If
 
-            WriteConversionLog(0, "", "", "", "", "", "Finished Recorded Documents", GlobalMethods.ConversionSections.Documents.ToString, GlobalMethods.EventType.End_Section.ToString.Replace("_", " "))
-        End If
+            If chkPlatDocs.Checked Then
+                WriteConversionLog(0, "", "", "", "", "", "Converting Plat Documents", GlobalMethods.ConversionSections.Documents.ToString, GlobalMethods.EventType.Start_Section.ToString.Replace("_", " "))
+                WriteLogEntry("Converting Plat Documents")
 
-        If chkPlatDocs.Checked Then
-            WriteConversionLog(0, "", "", "", "", "", "Converting Plat Documents", GlobalMethods.ConversionSections.Documents.ToString, GlobalMethods.EventType.Start_Section.ToString.Replace("_", " "))
-            WriteLogEntry("Converting Plat Documents")
+                ConvertPlatDocuments(srcConn, destConn)
 
-            ConvertPlatDocuments(srcConn, destConn)
+                WriteConversionLog(0, "", "", "", "", "", "Finished Plat Documents", GlobalMethods.ConversionSections.Documents.ToString, GlobalMethods.EventType.End_Section.ToString.Replace("_", " "))
+            End If
 
-            WriteConversionLog(0, "", "", "", "", "", "Finished Plat Documents", GlobalMethods.ConversionSections.Documents.ToString, GlobalMethods.EventType.End_Section.ToString.Replace("_", " "))
-        End If
+            ' One checkbox drives three party routines (deed, lis pendens and POA) under a single
+            ' start and end entry in the ConversionLog table.
+            If chkRecNames.Checked Then
+                WriteConversionLog(0, "", "", "", "", "", "Converting Recorded Parties", GlobalMethods.ConversionSections.Parties.ToString, GlobalMethods.EventType.Start_Section.ToString.Replace("_", " "))
+                WriteLogEntry("Converting Deed Parties...")
+                ConvertDeedParties(srcConn, destConn)
 
-        ' One checkbox drives three party routines (deed, lis pendens and POA) under a single
-        ' start and end entry in the ConversionLog table.
-        If chkRecNames.Checked Then
-            WriteConversionLog(0, "", "", "", "", "", "Converting Recorded Parties", GlobalMethods.ConversionSections.Parties.ToString, GlobalMethods.EventType.Start_Section.ToString.Replace("_", " "))
-            WriteLogEntry("Converting Deed Parties...")
-            ConvertDeedParties(srcConn, destConn)
+                WriteLogEntry("Converting Lis Penden Parties...")
+                ConvertLisPendenParties(srcConn, destConn)
 
-            WriteLogEntry("Converting Lis Penden Parties...")
-            ConvertLisPendenParties(srcConn, destConn)
+                WriteLogEntry("Converting POA Parties...")
+                ConvertPOAParties(srcConn, destConn)
 
-            WriteLogEntry("Converting POA Parties...")
-            ConvertPOAParties(srcConn, destConn)
+                WriteConversionLog(0, "", "", "", "", "", "Finished Recorded Parties", GlobalMethods.ConversionSections.Parties.ToString, GlobalMethods.EventType.End_Section.ToString.Replace("_", " "))
+            End If
 
-            WriteConversionLog(0, "", "", "", "", "", "Finished Recorded Parties", GlobalMethods.ConversionSections.Parties.ToString, GlobalMethods.EventType.End_Section.ToString.Replace("_", " "))
-        End If
+            ' One checkbox drives seven legal routines. The table log only shows the start and end of
+            ' the whole group, so the text log is the only place that shows which one was running.
+            If chkRecLegals.Checked Then
+                WriteConversionLog(0, "", "", "", "", "", "Converting Recorded Legals", GlobalMethods.ConversionSections.Legals.ToString, GlobalMethods.EventType.Start_Section.ToString.Replace("_", " "))
+                WriteLogEntry("Converting Deed Legals...")
+                ConvertDeedLegals(srcConn, destConn)
+
+                WriteLogEntry("Converting Lis Penden Legals...")
+                ConvertLisPendenLegals(srcConn, destConn)
 
-        ' One checkbox drives seven legal routines. The table log only shows the start and end of
-        ' the whole group, so the text log is the only place that shows which one was running.
-        If chkRecLegals.Checked Then
-            WriteConversionLog(0, "", "", "", "", "", "Converting Recorded Legals", GlobalMethods.ConversionSections.Legals.ToString, GlobalMethods.EventType.Start_Section.ToString.Replace("_", " "))
-            WriteLogEntry("Converting Deed Legals...")
-            ConvertDeedLegals(srcConn, destConn)
+                WriteLogEntry("Converting Plat Doc Legals...")
+                ConvertPlatDocumentLegals(srcConn, destConn)
 
-            WriteLogEntry("Converting Lis Penden Legals...")
-            ConvertLisPendenLegals(srcConn, destConn)
-
-            WriteLogEntry("Converting Plat Doc Legals...")
-            ConvertPlatDocumentLegals(srcConn, destConn)
-
-            WriteLogEntry("Converting Plat Mineral Legals...")
-            ConvertPlatMineralLegals(srcConn, destConn)
-
-            WriteLogEntry("Converting Plat SubDiv Legals...")
-            ConvertPlatSubDivLegals(srcConn, destConn)
-
-            WriteLogEntry("Converting Plat Sec/Twn/Rng Legals...")
-            ConvertPlatSTRLegals(srcConn, destConn)
-
-            WriteLogEntry("Converting Corner Legals...")
-            ConvertCornerLegals(srcConn, destConn)
-
-            WriteConversionLog(0, "", "", "", "", "", "Finished Recorded Legals", GlobalMethods.ConversionSections.Legals.ToString, GlobalMethods.EventType.End_Section.ToString.Replace("_", " "))
-        End If
-
-        ' Deed and lis pendens related documents share one start and end entry in the table.
-        If chkRecRelated.Checked Then
-            WriteConversionLog(0, "", "", "", "", "", "Converting Recorded Related Docs", GlobalMethods.ConversionSections.Related.ToString, GlobalMethods.EventType.Start_Section.ToString.Replace("_", " "))
-            WriteLogEntry("Converting Deed Related Docs...")
-            ConvertDeedRelatedDocs(srcConn, destConn)
-
-            WriteLogEntry("Converting Lis Penden Related Docs...")
-            ConvertLisPendenRelatedDocs(srcConn, destConn)
-
-            WriteConversionLog(0, "", "", "", "", "", "Finished Recorded Related Docs", GlobalMethods.ConversionSections.Related.ToString, GlobalMethods.EventType.End_Section.ToString.Replace("_", " "))
-        End If
-
-        If chkBurialDocs.Checked Then
-
-            WriteConversionLog(0, "", "", "", "", "", "Converting Burial Docs", GlobalMethods.ConversionSections.Documents.ToString, GlobalMethods.EventType.Start_Section.ToString.Replace("_", " "))
-
-            WriteLogEntry("Converting Burial Docs...")
-            ConvertBurialDocuments(srcConn, destConn)
-
-            WriteConversionLog(0, "", "", "", "", "", "Finished Burial Docs", GlobalMethods.ConversionSections.Documents.ToString, GlobalMethods.EventType.End_Section.ToString.Replace("_", " "))
-        End If
-
-        If chkFBNDocs.Checked Then
-
-            WriteConversionLog(0, "", "", "", "", "", "Converting FBN Docs", GlobalMethods.ConversionSections.Documents.ToString, GlobalMethods.EventType.Start_Section.ToString.Replace("_", " "))
-
-            WriteLogEntry("Converting FBN Docs...")
-            ConvertFBNDocuments(srcConn, destConn)
-
-            WriteConversionLog(0, "", "", "", "", "", "Finished FBN Docs", GlobalMethods.ConversionSections.Documents.ToString, GlobalMethods.EventType.End_Section.ToString.Replace("_", " "))
-        End If
-
-        If chkFBNNames.Checked Then
-
-            WriteConversionLog(0, "", "", "", "", "", "Converting FBN Names", GlobalMethods.ConversionSections.Parties.ToString, GlobalMethods.EventType.Start_Section.ToString.Replace("_", " "))
-
-            WriteLogEntry("Converting FBN Names...")
-            ConvertFBNOwners(srcConn, destConn)
-
-            WriteConversionLog(0, "", "", "", "", "", "Finished FBN Names", GlobalMethods.ConversionSections.Parties.ToString, GlobalMethods.EventType.End_Section.ToString.Replace("_", " "))
-        End If
-
-        If chkLienDocs.Checked Then
-            WriteConversionLog(0, "", "", "", "", "", "Converting Lien Docs", GlobalMethods.ConversionSections.Documents.ToString, GlobalMethods.EventType.Start_Section.ToString.Replace("_", " "))
-            WriteLogEntry("Converting Lien Docs...")
-            ConvertLienDocuments(srcConn, destConn)
-            WriteConversionLog(0, "", "", "", "", "", "Finished Lien Docs", GlobalMethods.ConversionSections.Documents.ToString, GlobalMethods.EventType.End_Section.ToString.Replace("_", " "))
-        End If
-
-        If chkLienNames.Checked Then
-            WriteConversionLog(0, "", "", "", "", "", "Converting Lien Parties", GlobalMethods.ConversionSections.Parties.ToString, GlobalMethods.EventType.Start_Section.ToString.Replace("_", " "))
-            WriteLogEntry("Converting Lien Parties...")
-            ConvertLienParties(srcConn, destConn)
-            WriteConversionLog(0, "", "", "", "", "", "Finished Lien Parties", GlobalMethods.ConversionSections.Parties.ToString, GlobalMethods.EventType.End_Section.ToString.Replace("_", " "))
-        End If
-
-        If chkConvMemos.Checked = True Then
-            WriteConversionLog(0, "", "", "", "", "", "Converting Memo Data", GlobalMethods.ConversionSections.Notes.ToString, GlobalMethods.EventType.Start_Section.ToString.Replace("_", " "))
-            WriteLogEntry("Converting Memo Datas...")
-            ConvertMemoData(srcConn, destConn)
-            WriteConversionLog(0, "", "", "", "", "", "Finished Memo Data", GlobalMethods.ConversionSections.Notes.ToString, GlobalMethods.EventType.End_Section.ToString.Replace("_", " "))
-        End If
-
-        ' Splitting is independent of both connections and runs before image conversion, so when
-        ' both are ticked the conversion sees the split files.
-        If chkSplitImages.Checked Then
-            WriteConversionLog(0, "", "", "", "", "", "Splitting Images", GlobalMethods.ConversionSections.SplitImages.ToString, GlobalMethods.EventType.Start_Section.ToString.Replace("_", " "))
-            WriteLogEntry("Splitting Images...")
-            SplitImages()
-            WriteConversionLog(0, "", "", "", "", "", "Finished Splitting Images", GlobalMethods.ConversionSections.SplitImages.ToString, GlobalMethods.EventType.End_Section.ToString.Replace("_", " "))
-        End If
-
-        'convert images
-        If chkImages.Checked Then
-            WriteConversionLog(0, "", "", "", "", "", "Converting Images", GlobalMethods.ConversionSections.Images.ToString, GlobalMethods.EventType.Start_Section.ToString.Replace("_", " "))
-            WriteLogEntry("Converting Images...")
-            ConvertImages(srcConn, destConn)
-            WriteConversionLog(0, "", "", "", "", "", "Finished Converting Images", GlobalMethods.ConversionSections.Images.ToString, GlobalMethods.EventType.End_Section.ToString.Replace("_", " "))
-        End If
-
-        WriteConversionLog(0, String.Empty, String.Empty, String.Empty, String.Empty, String.Empty, "End conversion", GlobalMethods.ConversionSections.Conversion.ToString, GlobalMethods.EventType.End_Conversion.ToString.Replace("_", " "))
-
-        WriteLogEntry("End conversion" & " [" & Now.ToShortDateString & " " & Now.ToLongTimeString & "]" & Environment.NewLine & Environment.NewLine)
-        ' The writer is flushed and closed before the completion message, so the text log is
-        ' complete once the user sees it.
-        mLogFileStreamWriter.Flush()
-        mLogFileStreamWriter.Close()
-
-        stat = New Status(0)
-        stat.UpdateMessage("Conversion complete!", True)
-
-        Me.Cursor = Cursors.Default
-        SetFormState(True)
-
-        'Close all the connections...
-        If Not IsNothing(srcOLEConn) Then
-        End If
-
-        If Not IsNothing(odbcConn) Then
-            odbcConn.Close()
-            odbcConn.Dispose()
-        End If
-
-        ' The destination connection is used right up to the end conversion entry, so it is closed
-        ' last.
-        destConn.Close()
-        destConn.Dispose()
-
+                WriteLogEntry("Converting Plat Mineral Legals...")
+                ConvertPlatMineralLegals(srcConn, destConn)
+
+                WriteLogEntry("Converting Plat SubDiv Legals...")
+                ConvertPlatSubDivLegals(srcConn, destConn)
+
+                WriteLogEntry("Converting Plat Sec/Twn/Rng Legals...")
+                ConvertPlatSTRLegals(srcConn, destConn)
+
+                WriteLogEntry("Converting Corner Legals...")
+                ConvertCornerLegals(srcConn, destConn)
+
+                WriteConversionLog(0, "", "", "", "", "", "Finished Recorded Legals", GlobalMethods.ConversionSections.Legals.ToString, GlobalMethods.EventType.End_Section.ToString.Replace("_", " "))
+            End If
+
+            ' Deed and lis pendens related documents share one start and end entry in the table.
+            If chkRecRelated.Checked Then
+                WriteConversionLog(0, "", "", "", "", "", "Converting Recorded Related Docs", GlobalMethods.ConversionSections.Related.ToString, GlobalMethods.EventType.Start_Section.ToString.Replace("_", " "))
+                WriteLogEntry("Converting Deed Related Docs...")
+                ConvertDeedRelatedDocs(srcConn, destConn)
+
+                WriteLogEntry("Converting Lis Penden Related Docs...")
+                ConvertLisPendenRelatedDocs(srcConn, destConn)
+
+                WriteConversionLog(0, "", "", "", "", "", "Finished Recorded Related Docs", GlobalMethods.ConversionSections.Related.ToString, GlobalMethods.EventType.End_Section.ToString.Replace("_", " "))
+            End If
+
+            If chkBurialDocs.Checked Then
+
+                WriteConversionLog(0, "", "", "", "", "", "Converting Burial Docs", GlobalMethods.ConversionSections.Documents.ToString, GlobalMethods.EventType.Start_Section.ToString.Replace("_", " "))
+
+                WriteLogEntry("Converting Burial Docs...")
+                ConvertBurialDocuments(srcConn, destConn)
+
+                WriteConversionLog(0, "", "", "", "", "", "Finished Burial Docs", GlobalMethods.ConversionSections.Documents.ToString, GlobalMethods.EventType.End_Section.ToString.Replace("_", " "))
+            End If
+
+            If chkFBNDocs.Checked Then
+
+                WriteConversionLog(0, "", "", "", "", "", "Converting FBN Docs", GlobalMethods.ConversionSections.Documents.ToString, GlobalMethods.EventType.Start_Section.ToString.Replace("_", " "))
+
+                WriteLogEntry("Converting FBN Docs...")
+                ConvertFBNDocuments(srcConn, destConn)
+
+                WriteConversionLog(0, "", "", "", "", "", "Finished FBN Docs", GlobalMethods.ConversionSections.Documents.ToString, GlobalMethods.EventType.End_Section.ToString.Replace("_", " "))
+            End If
+
+            If chkFBNNames.Checked Then
+
+                WriteConversionLog(0, "", "", "", "", "", "Converting FBN Names", GlobalMethods.ConversionSections.Parties.ToString, GlobalMethods.EventType.Start_Section.ToString.Replace("_", " "))
+
+                WriteLogEntry("Converting FBN Names...")
+                ConvertFBNOwners(srcConn, destConn)
+
+                WriteConversionLog(0, "", "", "", "", "", "Finished FBN Names", GlobalMethods.ConversionSections.Parties.ToString, GlobalMethods.EventType.End_Section.ToString.Replace("_", " "))
+            End If
+
+            If chkLienDocs.Checked Then
+                WriteConversionLog(0, "", "", "", "", "", "Converting Lien Docs", GlobalMethods.ConversionSections.Documents.ToString, GlobalMethods.EventType.Start_Section.ToString.Replace("_", " "))
+                WriteLogEntry("Converting Lien Docs...")
+                ConvertLienDocuments(srcConn, destConn)
+                WriteConversionLog(0, "", "", "", "", "", "Finished Lien Docs", GlobalMethods.ConversionSections.Documents.ToString, GlobalMethods.EventType.End_Section.ToString.Replace("_", " "))
+            End If
+
+            If chkLienNames.Checked Then
+                WriteConversionLog(0, "", "", "", "", "", "Converting Lien Parties", GlobalMethods.ConversionSections.Parties.ToString, GlobalMethods.EventType.Start_Section.ToString.Replace("_", " "))
+                WriteLogEntry("Converting Lien Parties...")
+                ConvertLienParties(srcConn, destConn)
+                WriteConversionLog(0, "", "", "", "", "", "Finished Lien Parties", GlobalMethods.ConversionSections.Parties.ToString, GlobalMethods.EventType.End_Section.ToString.Replace("_", " "))
+            End If
+
+            If chkConvMemos.Checked = True Then
+                WriteConversionLog(0, "", "", "", "", "", "Converting Memo Data", GlobalMethods.ConversionSections.Notes.ToString, GlobalMethods.EventType.Start_Section.ToString.Replace("_", " "))
+                WriteLogEntry("Converting Memo Datas...")
+                ConvertMemoData(srcConn, destConn)
+                WriteConversionLog(0, "", "", "", "", "", "Finished Memo Data", GlobalMethods.ConversionSections.Notes.ToString, GlobalMethods.EventType.End_Section.ToString.Replace("_", " "))
+            End If
+
+            ' Splitting is independent of both connections and runs before image conversion, so when
+            ' both are ticked the conversion sees the split files.
+            If chkSplitImages.Checked Then
+                WriteConversionLog(0, "", "", "", "", "", "Splitting Images", GlobalMethods.ConversionSections.SplitImages.ToString, GlobalMethods.EventType.Start_Section.ToString.Replace("_", " "))
+                WriteLogEntry("Splitting Images...")
+                SplitImages()
+                WriteConversionLog(0, "", "", "", "", "", "Finished Splitting Images", GlobalMethods.ConversionSections.SplitImages.ToString, GlobalMethods.EventType.End_Section.ToString.Replace("_", " "))
+            End If
+
+            'convert images
+            If chkImages.Checked Then
+                WriteConversionLog(0, "", "", "", "", "", "Converting Images", GlobalMethods.ConversionSections.Images.ToString, GlobalMethods.EventType.Start_Section.ToString.Replace("_", " "))
+                WriteLogEntry("Converting Images...")
+                ConvertImages(srcConn, destConn)
+                WriteConversionLog(0, "", "", "", "", "", "Finished Converting Images", GlobalMethods.ConversionSections.Images.ToString, GlobalMethods.EventType.End_Section.ToString.Replace("_", " "))
+            End If
+
+            WriteConversionLog(0, String.Empty, String.Empty, String.Empty, String.Empty, String.Empty, "End conversion", GlobalMethods.ConversionSections.Conversion.ToString, GlobalMethods.EventType.End_Conversion.ToString.Replace("_", " "))
+
+            WriteLogEntry("End conversion" & " [" & Now.ToShortDateString & " " & Now.ToLongTimeString & "]" & Environment.NewLine & Environment.NewLine)
+            ' The writer is flushed and closed before the completion message, so the text log is
+            ' complete once the user sees it.
+            mLogFileStreamWriter.Flush()
+            mLogFileStreamWriter.Close()
+
+            stat = New Status(0)
+            stat.UpdateMessage("Conversion complete!", True)
+        Finally
+            ' Also reached when a step throws. The writer is closed above after a complete run
+            ' (closing it again does nothing) and may be the previous run's when the failure came first.
+            If Not IsNothing(mLogFileStreamWriter) Then mLogFileStreamWriter.Close()
+            Me.Cursor = Cursors.Default
+            SetFormState(True)
+
+            'Close all the connections...
+            If Not IsNothing(srcOLEConn) Then
+            End If
+
+            If Not IsNothing(odbcConn) Then
+                odbcConn.Close()
+                odbcConn.Dispose()
+            End If
+
+            ' The destination connection is used right up to the end conversion entry, so it is closed
+            ' last.
+            destConn.Close()
+            destConn.Dispose()
+        End Try
     End Sub
 
     ''' <summary>

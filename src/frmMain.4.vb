@@ -131,12 +131,15 @@ Partial Public Class frmMain
         ' account.
         connSql.ConnectionString = Replace(Replace("Data Source=[server];Initial Catalog=[database];Integrated Security=SSPI;", "[database]", strDatabase), "[server]", strServer)
         connSql.Open()
-        Me.Cursor = Cursors.WaitCursor
-        ' The report receives the log folder text as its output location.
-        DoDocCountsReport(connSql, reportFilePath)
-        Me.Cursor = Cursors.Default
-        connSql.Close()
-        connSql.Dispose()
+        Try
+            Me.Cursor = Cursors.WaitCursor
+            ' The report receives the log folder text as its output location.
+            DoDocCountsReport(connSql, reportFilePath)
+        Finally
+            Me.Cursor = Cursors.Default
+            connSql.Close()
+            connSql.Dispose()
+        End Try
     End Sub
 
     ''' <summary>
@@ -151,11 +154,14 @@ Partial Public Class frmMain
         Dim reportFilePath As String = txtLogFolder.Text
         connSql.ConnectionString = Replace(Replace("Data Source=[server];Initial Catalog=[database];Integrated Security=SSPI;", "[database]", strDatabase), "[server]", strServer)
         connSql.Open()
-        Me.Cursor = Cursors.WaitCursor
-        DoMarriageLicenseBalanceReport(connSql, reportFilePath)
-        Me.Cursor = Cursors.Default
-        connSql.Close()
-        connSql.Dispose()
+        Try
+            Me.Cursor = Cursors.WaitCursor
+            DoMarriageLicenseBalanceReport(connSql, reportFilePath)
+        Finally
+            Me.Cursor = Cursors.Default
+            connSql.Close()
+            connSql.Dispose()
+        End Try
     End Sub
 
     ''' <summary>
@@ -170,11 +176,14 @@ Partial Public Class frmMain
         Dim reportFilePath As String = txtLogFolder.Text
         connSql.ConnectionString = Replace(Replace("Data Source=[server];Initial Catalog=[database];Integrated Security=SSPI;", "[database]", strDatabase), "[server]", strServer)
         connSql.Open()
-        Me.Cursor = Cursors.WaitCursor
-        DoTitlesBalancingReport(connSql, reportFilePath)
-        Me.Cursor = Cursors.Default
-        connSql.Close()
-        connSql.Dispose()
+        Try
+            Me.Cursor = Cursors.WaitCursor
+            DoTitlesBalancingReport(connSql, reportFilePath)
+        Finally
+            Me.Cursor = Cursors.Default
+            connSql.Close()
+            connSql.Dispose()
+        End Try
     End Sub
 
     Sub CreateConversionReport()
@@ -185,13 +194,16 @@ Partial Public Class frmMain
         Dim reportFilePath As String = txtLogFolder.Text
         connSql.ConnectionString = Replace(Replace("Data Source=[server];Initial Catalog=[database];Integrated Security=SSPI;", "[database]", strDatabase), "[server]", strServer)
         connSql.Open()
-        Me.Cursor = Cursors.WaitCursor
-        ' A new Status is made for each run and handed to the report.
-        Dim iStatus As New Status(0)
-        DoConversionReport(connSql, reportFilePath, iStatus)
-        Me.Cursor = Cursors.Default
-        connSql.Close()
-        connSql.Dispose()
+        Try
+            Me.Cursor = Cursors.WaitCursor
+            ' A new Status is made for each run and handed to the report.
+            Dim iStatus As New Status(0)
+            DoConversionReport(connSql, reportFilePath, iStatus)
+        Finally
+            Me.Cursor = Cursors.Default
+            connSql.Close()
+            connSql.Dispose()
+        End Try
 
     End Sub
 
@@ -211,12 +223,15 @@ Partial Public Class frmMain
         ' This is given the same server and database as connSql, so both point at one destination.
         DataController.CreateConnectionString(strServer, strDatabase)
 
-        Me.Cursor = Cursors.WaitCursor
-        Dim iStatus As New Status(0)
-        FindDocumentsWithoutImages(connSql, iStatus)
-        Me.Cursor = Cursors.Default
-        connSql.Close()
-        connSql.Dispose()
+        Try
+            Me.Cursor = Cursors.WaitCursor
+            Dim iStatus As New Status(0)
+            FindDocumentsWithoutImages(connSql, iStatus)
+        Finally
+            Me.Cursor = Cursors.Default
+            connSql.Close()
+            connSql.Dispose()
+        End Try
     End Sub
 
     Private Sub btnTest_Click(sender As System.Object, e As System.EventArgs)
@@ -317,6 +332,7 @@ MessageBoxButtons.OK, MessageBoxIcon.Information)
         ' Unlike the other log menu handler, this one also hands SharedConnection to the log form.
         lf.con = SharedConnection
         lf.ShowDialog()
+        lf.Dispose()
     End Sub
 
     ''' <summary>

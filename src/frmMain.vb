@@ -161,28 +161,32 @@ Partial Public Class frmMain
 
 
         cn.ConnectionString = connectionString
-        ' Open and ExecuteReader run before Clear, so if the server or table can't be reached the
-        ' exception reaches the caller and the combo box keeps its old items.
-        cn.Open()
-        cm.Connection = cn
+        Try
+            ' Open and ExecuteReader run before Clear, so if the server or table can't be reached the
+            ' exception reaches the caller and the combo box keeps its old items.
+            cn.Open()
+            cm.Connection = cn
 
-        sqlCmd = "SELECT Name FROM Instruments ORDER BY Name"
+            sqlCmd = "SELECT Name FROM Instruments ORDER BY Name"
 
-        cm.CommandText = sqlCmd
+            cm.CommandText = sqlCmd
 
-        'Populate grid with data
-        dr = cm.ExecuteReader
+            'Populate grid with data
+            dr = cm.ExecuteReader
 
-        cboInstruments.Items.Clear()
-        ' The blank item at index 0 lets the user choose no instrument type.
-        cboInstruments.Items.Add("") 'Store blank first
+            cboInstruments.Items.Clear()
+            ' The blank item at index 0 lets the user choose no instrument type.
+            cboInstruments.Items.Add("") 'Store blank first
 
-        ' Names arrive already sorted by the query, so the list shows them alphabetically after
-        ' the blank.
-        While dr.Read
-            cboInstruments.Items.Add(dr.Item("Name") & "")
-        End While
-        dr.Close()
+            ' Names arrive already sorted by the query, so the list shows them alphabetically after
+            ' the blank.
+            While dr.Read
+                cboInstruments.Items.Add(dr.Item("Name") & "")
+            End While
+            dr.Close()
+        Finally
+            cn.Close()
+        End Try
 
     End Sub
 

@@ -214,8 +214,8 @@ Partial Module modMain
                             Dim invalid As Image = New Image()
                             invalid = validator.Validate()
                             If Not (IsNothing(invalid)) Then
-                                ' The split wrote docNumber_0001.tif... counted from 1, so frame j - pg + 1 is page j.
-                                SetAndMoveImages(invalid, realSrcPath + docNumber + "_" + (j - pg + 1).ToString.PadLeft(4, "0") + ".tif", destPath + relativePath, sqlDestConnection, CopyOrMoveImage.Move)
+                                ' The split numbered its files from pg, so page j is docNumber_j.
+                                SetAndMoveImages(invalid, realSrcPath + docNumber + "_" + j.ToString.PadLeft(4, "0") + ".tif", destPath + relativePath, sqlDestConnection, CopyOrMoveImage.Move)
                             End If
                         Next
                         ' The multi-page original is deleted only for Move. With Copy, it stays

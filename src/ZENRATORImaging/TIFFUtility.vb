@@ -47,24 +47,27 @@ Public Class TIFFUtility
                 Dim newDocNumber As String
 
                 pageCount = multiPageImage.GetFrameCount(FrameDimension.Page)
-                For imageCounter As Integer = 1 To pageCount
-                    ' Document 12345, page 3 gives 12345-0003.tif. The four-digit padding keeps
-                    ' names in page order up to page 9999.
-                    newDocNumber = docNumber & "-" & imageCounter.ToString.PadLeft(4, "0"c) & ".tif"
-                    ' SelectActiveFrame counts frames from zero while imageCounter starts at 1.
-                    multiPageImage.SelectActiveFrame(FrameDimension.Page, imageCounter - 1)
-                    If Not annHandler Is Nothing Then
-                        ' The handler runs after the frame is selected and before it is saved,
-                        ' with the page number counted from 1.
-                        annHandler(multiPageImage, docNumber, imageCounter)
-                    End If
-                    ' A one-frame copy saved through a stream: libgdiplus (Mono) saves every frame of
-                    ' multiPageImage and takes a "\" in a path literally.
-                    Using pageStream As New FileStream(destinationPath & newDocNumber, FileMode.Create), page As Bitmap = multiPageImage.Clone(New Rectangle(0, 0, multiPageImage.Width, multiPageImage.Height), multiPageImage.PixelFormat)
-                        page.Save(pageStream, tiffEncoder, eParams)
-                    End Using
-                Next
-                multiPageImage.Dispose()
+                Try
+                    For imageCounter As Integer = 1 To pageCount
+                        ' Document 12345, page 3 gives 12345-0003.tif. The four-digit padding keeps
+                        ' names in page order up to page 9999.
+                        newDocNumber = docNumber & "-" & imageCounter.ToString.PadLeft(4, "0"c) & ".tif"
+                        ' SelectActiveFrame counts frames from zero while imageCounter starts at 1.
+                        multiPageImage.SelectActiveFrame(FrameDimension.Page, imageCounter - 1)
+                        If Not annHandler Is Nothing Then
+                            ' The handler runs after the frame is selected and before it is saved,
+                            ' with the page number counted from 1.
+                            annHandler(multiPageImage, docNumber, imageCounter)
+                        End If
+                        ' A one-frame copy saved through a stream: libgdiplus (Mono) saves every frame of
+                        ' multiPageImage and takes a "\" in a path literally.
+                        Using pageStream As New FileStream(destinationPath & newDocNumber, FileMode.Create), page As Bitmap = multiPageImage.Clone(New Rectangle(0, 0, multiPageImage.Width, multiPageImage.Height), multiPageImage.PixelFormat)
+                            page.Save(pageStream, tiffEncoder, eParams)
+                        End Using
+                    Next
+                Finally
+                    multiPageImage.Dispose()
+                End Try
 
             End If
         End If
@@ -102,18 +105,22 @@ Public Class TIFFUtility
                 Dim newDocNumber As String
 
                 pageCount = multiPageImage.GetFrameCount(FrameDimension.Page)
-                For imageCounter As Integer = 1 To pageCount
-                    ' This overload joins with an underscore, for example 12345_0001.tif, while
-                    ' the annotating overload uses a hyphen.
-                    newDocNumber = docNumber & "_" & imageCounter.ToString.PadLeft(4, "0"c) & ".tif"
-                    multiPageImage.SelectActiveFrame(FrameDimension.Page, imageCounter - 1)
-                    ' A one-frame copy saved through a stream: libgdiplus (Mono) saves every frame of
-                    ' multiPageImage and takes a "\" in a path literally.
-                    Using pageStream As New FileStream(destinationPath & newDocNumber, FileMode.Create), page As Bitmap = multiPageImage.Clone(New Rectangle(0, 0, multiPageImage.Width, multiPageImage.Height), multiPageImage.PixelFormat)
-                        page.Save(pageStream, tiffEncoder, eParams)
-                    End Using
-                Next
-                multiPageImage.Dispose()
+                Try
+                    For imageCounter As Integer = 1 To pageCount
+                        ' This overload joins with an underscore and numbers from startPage, for
+                        ' example 12345_0004.tif for the first frame with startPage 4, while the
+                        ' annotating overload uses a hyphen.
+                        newDocNumber = docNumber & "_" & (startPage + imageCounter - 1).ToString.PadLeft(4, "0"c) & ".tif"
+                        multiPageImage.SelectActiveFrame(FrameDimension.Page, imageCounter - 1)
+                        ' A one-frame copy saved through a stream: libgdiplus (Mono) saves every frame of
+                        ' multiPageImage and takes a "\" in a path literally.
+                        Using pageStream As New FileStream(destinationPath & newDocNumber, FileMode.Create), page As Bitmap = multiPageImage.Clone(New Rectangle(0, 0, multiPageImage.Width, multiPageImage.Height), multiPageImage.PixelFormat)
+                            page.Save(pageStream, tiffEncoder, eParams)
+                        End Using
+                    Next
+                Finally
+                    multiPageImage.Dispose()
+                End Try
 
             End If
         End If
@@ -172,7 +179,7 @@ Public Class TIFFUtility
             ' The trailing backslash is added only when Dept is not empty. An empty Dept puts the
             ' document folder directly under sCurrDir.
             If Not String.IsNullOrEmpty(Dept) Then Dept = Dept & "\"
-            If Not Directory.Exists(sCurrDir & "\" & fullDocNumber) Then
+            If Not Directory.Exists(sCurrDir & "\" & Dept & fullDocNumber) Then
                 Directory.CreateDirectory(sCurrDir & "\" & Dept & fullDocNumber)
             End If
             status.UpdateStatus("Processing multi-page images for document " & fullDocNumber, False)

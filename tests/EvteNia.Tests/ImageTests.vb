@@ -168,4 +168,31 @@ Public Class ImageTests
         Assert.True(File.Exists(Path.Combine(resources, "Images", "LIENS", "2021", "05", "06", "TX-0012-0001.tif")))
         Assert.Equal(1.0F, Pages(Path.Combine(resources, "Images", "RECORDER", "2019", "07", "08", "R-7-0001.tif")).Item2)
     End Sub
+
+    <Fact>
+    Public Sub MultipageFilesInAdvanceFollowTheStoredPagesUnderTheDepartment()
+        ' Document 2001B12-34 has two stored pages; a folder of its name already stands beside the
+        ' department folder that the split needs.
+        Dim db = NewDatabase(), images = NewFolder()
+        Rows(db, "INSERT INTO Documents (DocNumber, DepartmentID) VALUES (@p0, 1)", "2001B12-34")
+        Rows(db, "INSERT INTO Images (DocID, PageNumber) SELECT DocID, 1 FROM Documents UNION ALL SELECT DocID, 2 FROM Documents")
+        Directory.CreateDirectory(Path.Combine(images, "Vol1", "2001B12-34"))
+        File.WriteAllBytes(Path.Combine(images, "Vol1", "scan1.tif"), Tiff(255, 0))
+        Dim source = SourceFolder("advance.csv", "publicid,instrumentnumber,bookreel,pageframe,pages,imagedirectory" & vbLf & "scan1,2001,B12,34,2,\\192.168.1.5\Vol1\0005" & vbLf)
+        EvteNia.modMain.bImageFileSplitFailed = False
+        OnForm(Sub(f)
+                   Using src As New Odbc.OdbcConnection("Driver={Microsoft Text-Treiber (*.txt; *.csv)};dbq=" & source & "\"), dest As New SqlClient.SqlConnection("Data Source=" & Server & ";Initial Catalog=" & db & ";Integrated Security=SSPI;")
+                       src.Open()
+                       dest.Open()
+                       Dim reader = New Odbc.OdbcCommand("SELECT * FROM advance.csv", src).ExecuteReader()
+                       reader.Read()
+                       Call New EvteNia.ZENRATORImaging.TIFFUtility().ProcessMultipageFilesInAdvance(reader, dest, images & "/", "RECORDER", 1, New EvteNia.Status(1))
+                   End Using
+               End Sub)
+
+        Assert.False(EvteNia.modMain.bImageFileSplitFailed)
+        Dim folder = Path.Combine(images, "Vol1", "RECORDER", "2001B12-34")
+        Assert.Equal({"2001B12-34_0003.tif", "2001B12-34_0004.tif"}, Directory.GetFiles(folder).Select(Function(n) Path.GetFileName(n)).OrderBy(Function(n) n).ToArray())
+        Assert.Equal(0.0F, Pages(Path.Combine(folder, "2001B12-34_0004.tif")).Item2)
+    End Sub
 End Class

@@ -21,6 +21,8 @@ Public Class StartTests
                        Assert.Contains("MARRIAGE", f.cboDeptImageList.Items.Cast(Of String)())
                    End Using
                End Sub)
+        ' The lists' connections are closed.
+        Assert.Equal(0, OpenSessions(db))
     End Sub
 
     <Fact>
@@ -57,12 +59,18 @@ Public Class StartTests
     Public Sub UnitTestMenuSetsTheOdbcMappings()
         Dim saved = MappingFields().ToDictionary(Function(m) m, Function(m) m.GetValue(Nothing))
         Try
+            Dim oleRecordDate As String = Nothing
             Dim shown = OnForm(Sub(f)
+                                   f.radDb.Checked = True
+                                   f.UnitTestToolStripMenuItem.PerformClick()
+                                   oleRecordDate = EvteNia.modMain.deathRecDateField
                                    f.radDb.Checked = False
                                    f.UnitTestToolStripMenuItem.PerformClick()
                                End Sub)
-            Assert.Equal({"Conversion Variables set with testing values for ODBC Connection."}, shown)
+            Assert.Equal({"Conversion Variables set with testing values for OLE Connection.", "Conversion Variables set with testing values for ODBC Connection."}, shown)
             Assert.Equal("Code", EvteNia.modMain.instrumentCodeField)
+            ' The death record date column of each mapping stays set.
+            Assert.Equal({"DateEntered", "RecordDate"}, {oleRecordDate, EvteNia.modMain.deathRecDateField})
         Finally
             For Each m In saved
                 m.Key.SetValue(Nothing, m.Value)
@@ -73,6 +81,21 @@ Public Class StartTests
     Private Function MappingFields() As IEnumerable(Of FieldInfo)
         Return GetType(EvteNia.modMain).GetFields(BindingFlags.Public Or BindingFlags.NonPublic Or BindingFlags.Static).Where(Function(m) Not m.IsLiteral And Not m.IsInitOnly)
     End Function
+
+    <Fact>
+    Public Sub AFailedConvertReleasesItsConnectionsLogAndForm()
+        ' Instruments ticked, but InstrumentTypes.txt lacks the DocCode column.
+        Dim db = NewDatabase()
+        Assert.ThrowsAny(Of Exception)(Sub() RunConvert(db, SourceFolder("InstrumentTypes.txt", "Code,DocDesc" & vbLf & "WD,DEED" & vbLf), "chkInst"))
+        OnForm(Sub(f)
+                   Assert.True(f.btnConvert.Enabled And f.grpAreas.Enabled And f.MenuStrip1.Enabled)
+                   Assert.Equal(Cursors.Default, f.Cursor)
+                   ' The text log is closed, so it can be opened for writing again.
+                   Using New FileStream(Path.Combine(f.txtLogFolder.Text, "TestConversionLog.txt"), FileMode.Open, FileAccess.Write, FileShare.None)
+                   End Using
+               End Sub)
+        Assert.Equal(0, OpenSessions(db))
+    End Sub
 
     <Fact>
     Public Sub CheckDestinationReportsSuccessAndFailure()

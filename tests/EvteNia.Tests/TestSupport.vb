@@ -118,6 +118,18 @@ Public Module TestSupport
         Return If(table.Rows.Count = 0, Nothing, table.Rows(0)(0))
     End Function
 
+    ''' <summary>The stand-in sessions still open on db once the pools have let their idle ones go.</summary>
+    Public Function OpenSessions(db As String) As Integer
+        SqlConnection.ClearAllPools()
+        Dim count As Integer
+        For i = 1 To 50
+            count = CInt(Scalar("master", "SELECT COUNT(*) FROM information_schema.PROCESSLIST WHERE DB = @p0", db))
+            If count = 0 Then Exit For
+            Thread.Sleep(100)
+        Next
+        Return count
+    End Function
+
     ''' <summary>
     ''' Fills the form as a user would for a run of db from the source folder, ticks only the
     ''' named section boxes, and runs the program's own Convert. Returns the dialogs shown.
