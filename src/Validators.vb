@@ -474,10 +474,14 @@ End Class
 
 Partial Public Class CustomersValidator
     ''' <summary>
-    ''' The customer file gives the credit flag as text (ProcessCustomers passes the field as
-    ''' read): Y/YES/T/TRUE/1 turn the flag on, anything else leaves it.
+    ''' The customer file gives the credit and debit flags as text (ProcessCustomers passes each
+    ''' field as read): Y/YES/T/TRUE/1 turn the flag on, anything else leaves it.
     ''' </summary>
     Public Sub setCredit(ByVal Credit As String)
         setCredit(Credit IsNot Nothing AndAlso {"Y", "YES", "T", "TRUE", "1", "-1"}.Contains(Credit.Trim().ToUpper()))
+    End Sub
+
+    Public Sub setDebit(ByVal Debit As String)
+        setDebit(Debit IsNot Nothing AndAlso {"Y", "YES", "T", "TRUE", "1", "-1"}.Contains(Debit.Trim().ToUpper()))
     End Sub
 End Class

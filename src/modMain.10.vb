@@ -355,17 +355,21 @@ Partial Module modMain
         status = New Status(iRecCount)
         ' Do clerk updates
         Dim odbcReader As Odbc.OdbcDataReader = conData.executeReader
-        ' ***** read first record if it exists
-        Do While odbcReader.Read And frmMain.CheckBoxCancel.Checked = False
-            status.incrementCount()
-            ProcessFBNOwners(odbcReader, sqlDestConnection, status, conversionProblems)
-        Loop
+        Try
+            ' ***** read first record if it exists
+            Do While odbcReader.Read And frmMain.CheckBoxCancel.Checked = False
+                status.incrementCount()
+                ProcessFBNOwners(odbcReader, sqlDestConnection, status, conversionProblems)
+            Loop
+        Finally
+            ' *****CLEAN UP *********
 
-        ' *****CLEAN UP *********
-
-        odbcReader.Close()
-        conData.Dispose()
-        sqlUpdCmd.Dispose()
+            odbcReader.Close()
+            conData.Dispose()
+            sqlUpdCmd.Dispose()
+            conReader.Dispose()
+            da.Dispose()
+        End Try
 
     End Sub
 

@@ -106,10 +106,17 @@ Partial Module modMain
         Dim conSQL As String = String.Empty
         Dim conversionLogList As New List(Of ConversionLog)
         Dim strTable As String = String.Empty
-        ' The translation table is always read through ODBC, whatever radDb selects.
-        myCommand = New OdbcCommand
-        mySecondCommand = New OdbcCommand
-        myDataAdapter = New OdbcDataAdapter
+        ' The translation table is read through the provider of the connection passed in, OLE DB
+        ' or ODBC, as each caller reads its own tables.
+        If TypeOf conSrc Is OleDbConnection Then
+            myCommand = New OleDbCommand
+            mySecondCommand = New OleDbCommand
+            myDataAdapter = New OleDbDataAdapter
+        Else
+            myCommand = New OdbcCommand
+            mySecondCommand = New OdbcCommand
+            myDataAdapter = New OdbcDataAdapter
+        End If
         strTable = subDivTransTable
         'Set the connection to be used by our Command object
         myCommand.Connection = conSrc
@@ -122,7 +129,7 @@ Partial Module modMain
         conversionLog.ConversionSection = ConversionSections.Documents.ToString
         Dim sOldSubCode As String = ""
         Dim sNewSubCode As String = ""
-        Dim dataReader As OdbcDataReader = myCommand.executeReader
+        Dim dataReader As IDataReader = myCommand.executeReader
         ' Because And does not short-circuit, Read is called before the cancel box is checked.
         ' Cancelling stops the loop and leaves a partial map.
         While dataReader.Read() And Not frmMain.CheckBoxCancel.Checked
@@ -197,6 +204,8 @@ Partial Module modMain
 
         myCommand.CommandText = conSQL
         myDataAdapter.SelectCommand = myCommand
+        ' Emptied first, so the total counts only this pass's rows.
+        dataTable.Clear()
         myDataAdapter.Fill(dataTable)
 
         itemCount = dataTable.Rows.Count
@@ -243,10 +252,16 @@ Partial Module modMain
                 ' A zero ID means the subdivision is not stored yet.
                 Dim subdivId As Integer = GetSubIDByName(sqlDestConnection, subdivisionName)
                 If subdivId = 0 And Not String.IsNullOrEmpty(subdivisionName) Then
-                    ' This pass never creates the "No City" row. Only the mineral-survey pass adds
-                    ' it, when a row there has no city name.
+                    ' The "No City" row is added here when the mineral-survey pass, with no row
+                    ' lacking a city name, has not added it.
                     Dim cityName As String = "No City"  'We need some city name to put into table
                     Dim cityId = GetCityIDByName(sqlDestConnection, cityName)
+                    If cityId = 0 Then
+                        Dim cityValidator As CitiesValidator = New CitiesValidator
+                        cityValidator.setCityName(cityName, True, conversionLogList, conversionLog)
+                        InsertCity(cityValidator.Validate())
+                        cityId = GetCityIDByName(sqlDestConnection, cityName)
+                    End If
                     validator.setCityID(cityId)
                     Dim subdivision = validator.Validate()
                     InsertSubdivision(subdivision)

@@ -94,7 +94,7 @@ Partial Module modMain
 
             _DebitCustomer = GetDataField(dataReader, "DebitCustomer")
             _DebitCustomer = Cleaner.cleanText(_DebitCustomer, logs, conversionLog)
-            _Customers.setDebit(False)
+            _Customers.setDebit(_DebitCustomer)
 
             _CustomerCode = GetDataField(dataReader, "CustomerCode")
             _CustomerCode = Cleaner.cleanText(_CustomerCode, logs, conversionLog)
@@ -104,8 +104,8 @@ Partial Module modMain
 
             InsertCustomer(con, _Customer)
 
-            ' Logs are stored and cleared after each successful record. If an earlier step throws,
-            ' the entries stay in the shared list and are stored with a later record.
+            ' Logs are stored and cleared after each record; a record that throws stores its own in
+            ' the Catch, so none is left in the shared list for a later record.
             If logs.Any Then
                 ConversionLogProvider.StoreConversionLogs(logs)
                 logs.Clear()
@@ -115,6 +115,7 @@ Partial Module modMain
         Catch ex As Exception
             ' Each customer is caught on its own, so one bad row is logged and the caller can go
             ' on to the next.
+            StoreLogs(logs, 0)
             WriteConversionLog(0, String.Empty, String.Empty, String.Empty, ex.Message, If(ex.InnerException IsNot Nothing, ex.InnerException.ToString(), String.Empty), "Exception occurred processing customer record for " & _Name, ConversionSections.Customers.ToString(), EventType.Exception.ToString())
         End Try
 
@@ -153,18 +154,21 @@ Partial Module modMain
 
         Dim instrumentsMappingTable_RecordCount As Integer
 
-        While instrumentsMappingTable_DataReader.Read()
-            instrumentsMappingTable_RecordCount += 1
-            Dim oldcode As String = ""
-            Dim newcode As String = ""
-            oldcode = instrumentsMappingTable_DataReader("OldCode")
-            newcode = instrumentsMappingTable_DataReader("NewCode")
-            ' OldCode must be unique across the mapping table, because Dictionary.Add throws on a
-            ' duplicate key and the whole load stops with nothing returned.
-            imDictionary.Add(oldcode, newcode)
-        End While
-
-        instrumentsMappingTable_DataReader.Close()
+        Try
+            While instrumentsMappingTable_DataReader.Read()
+                instrumentsMappingTable_RecordCount += 1
+                Dim oldcode As String = ""
+                Dim newcode As String = ""
+                oldcode = instrumentsMappingTable_DataReader("OldCode")
+                ' Appending "" turns a null NewCode into an empty code.
+                newcode = instrumentsMappingTable_DataReader("NewCode") & ""
+                ' OldCode must be unique across the mapping table, because Dictionary.Add throws on a
+                ' duplicate key and the whole load stops with nothing returned.
+                imDictionary.Add(oldcode, newcode)
+            End While
+        Finally
+            instrumentsMappingTable_DataReader.Close()
+        End Try
 
         Return imDictionary
     End Function

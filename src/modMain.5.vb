@@ -175,6 +175,7 @@ Partial Module modMain
 
         Catch ex As Exception
             'this is a bad 'un so report it and write any log records
+            StoreLogs(logsList, 0)
             WriteConversionLog(0, log.DocNumber, instTypeCode, documentTypeID, ex.Message,
                                If(ex.InnerException IsNot Nothing, ex.InnerException.ToString(), String.Empty),
                                "Exception occurred creating POA document record",

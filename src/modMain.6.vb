@@ -135,6 +135,8 @@ Partial Module modMain
                 logsList.Clear()
             End If
         Catch ex As Exception
+            ' The record's logs are stored under no document, so none is left for the next record.
+            StoreLogs(logsList, 0)
             GlobalMethods.WriteConversionLog(0, logEntry.DocNumber, instCodeForConLog, instCodeFieldVal, ex.Message, (If(ex.InnerException IsNot Nothing, ex.InnerException.ToString, String.Empty)), _
                                              "Exception occurred creating document record", GlobalMethods.ConversionSections.Documents.ToString(), GlobalMethods.EventType.Exception.ToString())
         End Try
@@ -320,9 +322,9 @@ Partial Module modMain
             End If
 
             'set rec date
+            ' An empty or unparsable date counts as the earliest, so it never replaces a kept entry.
+            dateFiled = DateTime.MinValue
             Try
-                ' dateFiled is not reset for each row. An empty or unparsable date leaves the
-                ' previous row's value in place, and that value is used in the comparison.
                 dateFiledVal = GlobalMethods.GetDataField(dataReader, filedDateField)
                 If Not String.IsNullOrEmpty(dateFiledVal) Then
                     dateFiled = GlobalMethods.ParseDateTime(dateFiledVal, "RecDate", Nothing, Nothing, "").Value
@@ -333,7 +335,7 @@ Partial Module modMain
             End Try
 
             ' Rows arrive sorted by DocNum, so repeats of a document are adjacent. The date check
-            ' compares against the previous row's date, not the date of the entry already kept.
+            ' compares against the date of the entry already kept (lastFileDate).
             If currDocNumber = lastDocNumber Then
                 ' The comparison is strict, so when two rows share a filed date the earlier row's
                 ' type is kept. For example, rows dated 2010 then 2012 keep the 2012 type.
@@ -345,6 +347,7 @@ Partial Module modMain
                     End If
                     workingDict.Add(currDocNumber, instCode)
                     recCount += 1
+                    lastFileDate = dateFiled
                 End If
             Else
                 ' A new number is added directly. If a number shows up again after a different
@@ -352,15 +355,16 @@ Partial Module modMain
                 ' duplicates.
                 workingDict.Add(currDocNumber, instCode)
                 recCount += 1
+                lastFileDate = dateFiled
             End If
 
             lastDocNumber = currDocNumber
 
-            lastFileDate = dateFiled
-
         End While
         dataReader.Close()
         srcCmd.Dispose()
+        sqlDestCmd.Dispose()
+        dataAdapter.Dispose()
 
         sqlCmd.Dispose()
 

@@ -132,7 +132,9 @@ Partial Module modMain
 
         Catch ex As Exception
             ' Every failure for a record is logged and swallowed here, so one bad row does not
-            ' stop the batch loop in the caller.
+            ' stop the batch loop in the caller. The record's logs are stored under no document,
+            ' so none is left for the next record.
+            StoreLogs(logsList, 0)
             WriteConversionLog(GlobalMethods.EventType.Exception, newRef.DocNumber, dataReference, ayDocDef,
                                                      ex.Message,
                                                      If(ex.InnerException IsNot Nothing, ex.InnerException.ToString(), String.Empty),

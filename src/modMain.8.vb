@@ -151,6 +151,7 @@ Partial Module modMain
                 logsList.Clear()
             End If
         Catch ex As Exception
+            StoreLogs(logsList, 0)
             WriteConversionLog(0, log.DocNumber, prefix, instCode, ex.Message, If(ex.InnerException IsNot Nothing, ex.InnerException.ToString(), String.Empty), "Exception occurred creating document record", ConversionSections.Documents.ToString(), EventType.Exception.ToString())
         End Try
     End Sub
@@ -210,14 +211,19 @@ Partial Module modMain
         Dim deedStatus As New Status(recCount)
         Dim dataReaderParties As OdbcDataReader = rsParties.executeReader()
 
-        ' Cancellation is checked once per row. Rows handled before it stay stored.
-        While dataReaderParties.Read() And Not frmMain.CheckBoxCancel.Checked
-            deedStatus.incrementCount()
-            ProcessDeedParties(dataReaderParties, sqlDestConnection, deedStatus, logslist)
-        End While
-        dataReaderParties.Close()
-        rsParties.Dispose()
-        daPartiesCmd.Dispose()
+        Try
+            ' Cancellation is checked once per row. Rows handled before it stay stored.
+            While dataReaderParties.Read() And Not frmMain.CheckBoxCancel.Checked
+                deedStatus.incrementCount()
+                ProcessDeedParties(dataReaderParties, sqlDestConnection, deedStatus, logslist)
+            End While
+        Finally
+            dataReaderParties.Close()
+            rsParties.Dispose()
+            daPartiesCmd.Dispose()
+            sqlCmdRecCount.Dispose()
+            daParties.Dispose()
+        End Try
     End Sub
 
     Public Sub ProcessDeedParties(dataReader As Object, sqlDestConnection As SqlConnection, status As Status, logsList As List(Of ConversionLog))

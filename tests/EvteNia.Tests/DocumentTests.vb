@@ -71,8 +71,9 @@ Public Class DocumentTests
             "deeds.csv", Deeds &
                          "2001  00007,DEED,WD,06/04/1998,,,,,," & vbLf &
                          "2001-00005,MISC,WD,06/02/1998,,,,,," & vbLf &
-                         "2001-00006,MISC,DD-214,06/03/1998,,,,,," & vbLf,
-            "poatty.csv", Poa, "lispend.csv", LisPendens, "platindx.csv", Plat)
+                         "2001-00006,MISC,DD-214,06/03/1998,,,,,," & vbLf &
+                         "2001  00008,MISC,,,,,,,," & vbLf,
+            "poatty.csv", Poa & "2001  00008,,," & vbLf, "lispend.csv", LisPendens, "platindx.csv", Plat)
 
         RunConvert(db, src, "chkRecDocs")
 
@@ -93,9 +94,11 @@ Public Class DocumentTests
                          Rows.Cast(Of DataRow)().Select(Function(r) String.Join("|", r(0), r(1), r(2), r(3), CDate(r(4)).ToString("yyyy-MM-dd HH:mm:ss"),
                                                                                 If(IsDBNull(r(5)), "", CDate(r(5)).ToString("yyyy-MM-dd")))))
 
-        ' A number with a space (after cleaning) is not stored; its logs stay off the next document.
-        Assert.Equal({"0|Comment|Cleaned text", "0|Exception|Exception occurred creating deed document record"},
-                     Lines(db, "SELECT DocID, Type, Comment FROM ConversionLog WHERE DocNumber = '2001  00007' ORDER BY Type"))
+        ' A number with a space (after cleaning), deed or POA, is not stored; its logs are, off the
+        ' next document.
+        Assert.Equal({"2001  00007|0|Comment|Cleaned text", "2001  00007|0|Exception|Exception occurred creating deed document record",
+                      "2001  00008|0|Comment|Cleaned text", "2001  00008|0|Exception|Exception occurred creating POA document record"},
+                     Lines(db, "SELECT DocNumber, DocID, Type, Comment FROM ConversionLog WHERE DocNumber LIKE '2001  %' ORDER BY DocNumber, Type"))
         Assert.Equal(5, CInt(Scalar(db, "SELECT COUNT(*) FROM Documents")))
     End Sub
 

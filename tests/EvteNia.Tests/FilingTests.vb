@@ -140,10 +140,10 @@ Public Class FilingTests
     Public Sub LienTypeIsTheLatestEntryTranslatedOrTheDefault()
         Dim db = NewDatabase()
         AddInstruments(db, "MILN", "MECLN", "LIEN", "JDG")
-        ' L-1 a translated code, L-2 two entries (the later one counts), L-3 an unknown code, L-4
-        ' no entry at all.
+        ' L-1 a translated code, L-2 three entries (the latest filed counts), L-3 an unknown code,
+        ' L-4 no entry at all.
         Dim src = SourceFolder("entry.csv", "DocNum,DocType,FileDate" & vbCrLf &
-                               "L-2,DEFJGT,06/01/2012" & vbCrLf & "L-1,MECCLN,01/05/2005" & vbCrLf & "L-2,NOTLN,01/01/2010" & vbCrLf & "L-3,ZZZ,02/02/2002" & vbCrLf,
+                               "L-2,DEFJGT,06/01/2012" & vbCrLf & "L-1,MECCLN,01/05/2005" & vbCrLf & "L-2,NOTLN,01/01/2010" & vbCrLf & "L-2,MECCLN,01/01/2011" & vbCrLf & "L-3,ZZZ,02/02/2002" & vbCrLf,
                                "master.csv", "DocNum,FileDate" & vbCrLf & "L-1," & vbCrLf & "L-2," & vbCrLf & "L-3," & vbCrLf & "L-4," & vbCrLf)
         RunConvert(db, src, "chkLienDocs")
 
@@ -191,6 +191,9 @@ Public Class FilingTests
 
         Assert.Equal(0, CInt(Scalar(db, "SELECT COUNT(*) FROM Documents")))
         Assert.Equal({"FBN 12", "L  1"}, Table(db, "SELECT DocNumber FROM ConversionLog WHERE Exception LIKE 'Document Number has spaces%' ORDER BY LogId").Select(Function(r) r(0)))
+        ' The lien's cleaning log is stored with it, under no document.
+        Assert.Equal({New Object() {0, "Cleaned text"}, New Object() {0, "Exception occurred creating lis penden document record"}},
+                     Table(db, "SELECT DocID, Comment FROM ConversionLog WHERE DocNumber = @p0 ORDER BY Comment", "L  1"))
     End Sub
 
 End Class
