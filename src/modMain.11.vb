@@ -258,9 +258,9 @@ Partial Module modMain
                             End If
                         End If
                     Next
-                    ' Only under the limit are the notes assigned back to the document. Pipes
-                    ' become line breaks, and segments already stored as links still appear in the
-                    ' text.
+                    ' Under the limit the whole memo is appended: pipes become line breaks, and
+                    ' segments already stored as links still appear in the text. Over it, the notes
+                    ' keep the segments added above.
                     If Not bExceedsLength Then
                         memo1 = memo1.Replace("|", System.Environment.NewLine)
                         If String.IsNullOrWhiteSpace(sNotes) Then
@@ -268,9 +268,8 @@ Partial Module modMain
                         Else
                             sNotes = sNotes & System.Environment.NewLine & Cleaner.cleanText(memo1, logsList, newLog)
                         End If
-
-                        ExistingDoc.Notes = sNotes
                     End If
+                    ExistingDoc.Notes = sNotes
 
                     ' The document is updated even when the limit was exceeded.
                     Documents.UpdateDocument(ExistingDoc)
@@ -314,10 +313,10 @@ Partial Module modMain
                     End If
                     bChanged = True
                 End If
-                ' Only one zero is added. Example: "98-1234" becomes "1998-01234", but "98-123"
-                ' becomes "1998-0123".
+                ' The sequence is padded to five digits. Example: "98-1234" becomes "1998-01234",
+                ' and "98-123" becomes "1998-00123".
                 If Len(sseq) < 5 Then
-                    sseq = "0" & sseq
+                    sseq = sseq.PadLeft(5, "0"c)
                     bChanged = True
                 End If
                 If bChanged Then

@@ -36,7 +36,7 @@ Module modMain
             If DocID = 0 And Len(DocNumber) > 10 Then
                 If DocNumber.Contains("-00") Then
                     strDocID = DocNumber.Replace("-00", "-0")
-                    DocID = GetKeyIdWithAttachment(sqlDestConnection, strDocID, LIEN_KEY)
+                    DocID = GetKeyIdWithAttachment(sqlDestConnection, strDocID, DEED_KEY)
                     If DocID > 0 And DocNumber <> DocNumber.Replace("-00", "-0") Then
                         frmMain.WriteLogEntry("    Mismatch between Doc# formats Deed Name Doc#: " & DocNumber & " Deed Doc#: " & DocNumber.Replace("-00", "-0"))
                     End If
@@ -163,6 +163,8 @@ Module modMain
         dataReader.Close()
         currentCommand.Dispose()
         odbcSelectCMD.Dispose()
+        odbcRecordCountCMD.Dispose()
+        count.Dispose()
     End Sub
 
 

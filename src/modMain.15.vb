@@ -265,14 +265,21 @@ Partial Module modMain
 
                     ' The image is opened only to count its pages and is disposed at once. It is
                     ' read from a copy in memory (Image.FromFile would keep the file locked), so the
-                    ' split and the move below find it unlocked.
-                    Dim img As System.Drawing.Bitmap = CType(System.Drawing.Image.FromStream(New MemoryStream(File.ReadAllBytes(fileName))), System.Drawing.Bitmap)
-                    Dim pgcount As Integer = img.GetFrameCount(Drawing.Imaging.FrameDimension.Page)
-                    img.Dispose()
+                    ' split and the move below find it unlocked. A file that is no image is logged
+                    ' and left where it is.
+                    Dim pgcount As Integer
+                    Try
+                        Dim img As System.Drawing.Bitmap = CType(System.Drawing.Image.FromStream(New MemoryStream(File.ReadAllBytes(fileName))), System.Drawing.Bitmap)
+                        pgcount = img.GetFrameCount(Drawing.Imaging.FrameDimension.Page)
+                        img.Dispose()
+                    Catch ex As Exception
+                        frmMain.WriteLogEntry("could not open file " & fileName & ". Unable to split image.")
+                        Continue For
+                    End Try
                     'Get filename without _0001 suffix
                     Dim tifRoot As String = Path.GetFileName(fileName)
-                    ' For example, "C:\src\a\123.tif" gives "123".
-                    tifRoot = tifRoot.Substring(0, tifRoot.LastIndexOf("."))
+                    ' For example, "C:\src\a\123.tif" gives "123", and "C:\src\a\123" gives "123".
+                    tifRoot = Path.GetFileNameWithoutExtension(tifRoot)
                     If pgcount > 1 Then
                         Dim tifUtil As New ZENRATORImaging.TIFFUtility
                         ' The split writes its pages into the source folder. The names built below
@@ -311,27 +318,27 @@ Partial Module modMain
             If copyMoveType = GlobalMethods.CopyOrMoveImage.Move Then
                 Try
                     File.Move(sourceFile, destFile)
-                Catch ex As Exception 'Throws excpetion if dest File already exists
-                    frmMain.WriteLogEntry(destFile & " image file already exists")
+                Catch ex As Exception 'Throws excpetion if dest File already exists or the move fails
+                    frmMain.WriteLogEntry(destFile & " image file not moved: " & ex.Message)
                 End Try
 
             ElseIf copyMoveType = GlobalMethods.CopyOrMoveImage.CopySkip Then
                 Try
                     ' With overwrite False, an existing destination throws and is left untouched.
                     File.Copy(sourceFile, destFile, False)
-                Catch ex As Exception 'Throws excpetion if dest File already exists
-                    frmMain.WriteLogEntry(destFile & " image file already exists")
+                Catch ex As Exception 'Throws excpetion if dest File already exists or the copy fails
+                    frmMain.WriteLogEntry(destFile & " image file not copied: " & ex.Message)
                 End Try
             Else
-                If File.Exists(destFile) Then
-                    Try
+                Try
+                    If File.Exists(destFile) Then
                         File.Copy(sourceFile, destFile, True)
-                    Catch ex As Exception 'Throws excpetion if dest File already exists
-                        frmMain.WriteLogEntry("Overwriting file " & destFile)
-                    End Try
-                Else
-                    File.Copy(sourceFile, destFile, True)
-                End If
+                    Else
+                        File.Copy(sourceFile, destFile, True)
+                    End If
+                Catch ex As Exception 'Throws excpetion if the copy fails
+                    frmMain.WriteLogEntry(destFile & " image file not copied: " & ex.Message)
+                End Try
             End If
 
         End If

@@ -64,9 +64,10 @@ Partial Module modMain
                 End If
                 If result = 0 Then
                     ' Strips trailing letters one at a time, and each strip inserts a zero after
-                    ' every dash. For example, "TX-12AB" becomes "TX-012A" and then "TX-0012".
+                    ' every dash. For example, "TX-12AB" becomes "TX-012A" and then "TX-0012". A
+                    ' number with no digits keeps its first character.
                     Dim lastLetter As String = docNumber.Substring(Len(docNumber) - 1)
-                    While Not IsNumeric(lastLetter)
+                    While Not IsNumeric(lastLetter) And Len(docNumber) > 1
                         docNumber = docNumber.Substring(0, Len(docNumber) - 1)
                         If docNumber.Contains("-") Then
                             docNumber = docNumber.Replace("-", "-0")
@@ -242,7 +243,10 @@ Partial Module modMain
                 End If
             Next
         Catch ex As Exception
+            ConversionLogWriter.LogException(scv.DocID, scv.DocNumber, ConversionSections.Images, "Exception occurred converting images", ex, EventType.Exception)
         End Try
+        ' The entries the image location's cleaning added belong to this document.
+        StoreLogs(logsList, scv.DocID)
     End Sub
 
 #End Region

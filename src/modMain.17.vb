@@ -160,6 +160,8 @@ Partial Module modMain
 
         Catch ex As Exception
             ' The exception entry always uses DocID 0, and sFileName is always empty on this path.
+            ' Entries already gathered for this row are stored with it, so none reach the next row.
+            StoreLogs(logsList, 0)
             GlobalMethods.WriteConversionLog(0, newDocumentLog.DocNumber, sFileName, sDocType, ex.Message, If(ex.InnerException IsNot Nothing, ex.InnerException.ToString, String.Empty), "Exception occurred creating scan file document record", GlobalMethods.ConversionSections.Documents.ToString, GlobalMethods.EventType.Exception.ToString)
         End Try
     End Sub
@@ -301,6 +303,7 @@ Partial Module modMain
             End If
 
         Catch ex As Exception
+            StoreLogs(logsList, 0)
             GlobalMethods.WriteConversionLog(0, newDocumentLog.DocNumber, sFileName, sDocType, ex.Message, If(ex.InnerException IsNot Nothing, ex.InnerException.ToString, String.Empty), "Exception occurred creating scan file document record", GlobalMethods.ConversionSections.Documents.ToString, GlobalMethods.EventType.Exception.ToString)
         End Try
     End Sub

@@ -20,11 +20,11 @@ Partial Module modMain
         If File.Exists(srcPathFile) Then
             If copyMoveType = GlobalMethods.CopyOrMoveImage.Move Then
                 Try
-                    ' File.Move throws when the destination exists. Every failure is caught and
-                    ' logged, and the source file stays in place.
+                    ' File.Move throws when the destination exists or the move fails. Every
+                    ' failure is caught and logged, and the source file stays in place.
                     File.Move(srcPathFile, destPathFile)
                 Catch ex As Exception
-                    frmMain.WriteLogEntry(FileName + " image file already exists")
+                    frmMain.WriteLogEntry(FileName + " image file not moved: " + ex.Message)
                 End Try
             ElseIf copyMoveType = GlobalMethods.CopyOrMoveImage.CopySkip Then
                 Try
@@ -32,14 +32,14 @@ Partial Module modMain
                     ' logged.
                     File.Copy(srcPathFile, destPathFile, False)
                 Catch ex As Exception
-                    frmMain.WriteLogEntry(FileName + " image file already exists")
+                    frmMain.WriteLogEntry(FileName + " image file not copied: " + ex.Message)
                 End Try
             Else
                 If File.Exists(destPathFile) Then
                     Try
                         File.Copy(srcPathFile, destPathFile, True)
                     Catch ex As Exception
-                        frmMain.WriteLogEntry("Overwriting file " + FileName)
+                        frmMain.WriteLogEntry(FileName + " image file not copied: " + ex.Message)
                     End Try
                 Else
                     ' Not wrapped in Try, so any failure here propagates to the caller.
@@ -47,10 +47,10 @@ Partial Module modMain
                 End If
             End If
 
-            ' Runs whenever the source file exists, even if the move or copy above failed and was
-            ' only logged. The existence check keeps a rerun from adding the same page twice. The
-            ' page count is then recomputed from the database.
-            If Not GlobalMethods.ImageExists(sqlDestConnection, DocID, PageNumber) Then
+            ' Runs when the destination file is there, even if the move or copy above failed and
+            ' was only logged (an existing destination is kept). The existence check keeps a rerun
+            ' from adding the same page twice. The page count is then recomputed from the database.
+            If File.Exists(destPathFile) AndAlso Not GlobalMethods.ImageExists(sqlDestConnection, DocID, PageNumber) Then
                 ConversionStorage.DataController.Images.StoreImage(image)
                 GlobalMethods.UpdateDocPages(sqlDestConnection, DocID, GlobalMethods.GetDocPages(sqlDestConnection, DocID))
             End If
@@ -85,20 +85,20 @@ Partial Module modMain
                     Try
                         File.Move(srcPathFile, destPathFile)
                     Catch ex As Exception
-                        frmMain.WriteLogEntry(FileName + " image file already exists")
+                        frmMain.WriteLogEntry(FileName + " image file not moved: " + ex.Message)
                     End Try
                 ElseIf copyMoveType = GlobalMethods.CopyOrMoveImage.CopySkip Then
                     Try
                         File.Copy(srcPathFile, destPathFile, False)
                     Catch ex As Exception
-                        frmMain.WriteLogEntry(FileName + " image file already exists")
+                        frmMain.WriteLogEntry(FileName + " image file not copied: " + ex.Message)
                     End Try
                 Else
                     If File.Exists(destPathFile) Then
                         Try
                             File.Copy(srcPathFile, destPathFile, True)
                         Catch ex As Exception
-                            frmMain.WriteLogEntry("Overwriting file " + FileName)
+                            frmMain.WriteLogEntry(FileName + " image file not copied: " + ex.Message)
                         End Try
                     Else
                         ' Not wrapped in Try, so any failure here propagates to the caller.
@@ -106,10 +106,10 @@ Partial Module modMain
                     End If
                 End If
 
-                ' Runs whenever the source file exists, even if the move or copy above failed and
-                ' was only logged. The existence check keeps a rerun from adding the same page
-                ' twice.
-                If Not GlobalMethods.ImageExists(sqlDestConnection, DocID, PageNumber) Then
+                ' Runs when the destination file is there, even if the move or copy above failed
+                ' and was only logged (an existing destination is kept). The existence check keeps
+                ' a rerun from adding the same page twice.
+                If File.Exists(destPathFile) AndAlso Not GlobalMethods.ImageExists(sqlDestConnection, DocID, PageNumber) Then
                     ConversionStorage.DataController.Images.StoreImage(image)
                     GlobalMethods.UpdateDocPages(sqlDestConnection, DocID, GlobalMethods.GetDocPages(sqlDestConnection, DocID))
                 End If
@@ -159,14 +159,14 @@ End Module
                             percent = 1
                         End If
 
-                        ' Estimated total run time from the start, not time remaining: elapsed
-                        ' ticks times 100 divided by percent done. Example: 10 minutes elapsed at
-                        ' 25% gives 40 minutes.
-                        Dim runTime As Long = Now.Subtract(dtStartDate).Ticks * 100
-                        runTime = CLng(runTime / percent)
+                        ' Estimated time remaining: elapsed ticks times 100 divided by percent
+                        ' done, less the time elapsed. Example: 10 minutes elapsed at 25% gives 30
+                        ' minutes.
+                        Dim elapsed As Long = Now.Subtract(dtStartDate).Ticks
+                        Dim runTime As Long = CLng(elapsed * 100 / percent) - elapsed
                         Dim dtEstTime As TimeSpan = New TimeSpan(runTime)
 
-                        frmMain.lblStatus.Text = " Percent: " + percent.ToString() + "%" + " Count: " + currentCount.ToString + " " + Message + " ETA: " + dtEstTime.Hours.ToString() + " hours " + dtEstTime.Minutes.ToString() + " minutes"
+                        frmMain.lblStatus.Text = " Percent: " + percent.ToString() + "%" + " Count: " + currentCount.ToString + " " + Message + " ETA: " + Int(dtEstTime.TotalHours).ToString() + " hours " + dtEstTime.Minutes.ToString() + " minutes"
                         dtLastUpdate = Now
                     End If
                     previousPercent = percent
@@ -225,7 +225,7 @@ End Module
                         .OriginalValue = AssessorNumber,
                         .NewValue = sAssessorNumber})
                 Else
-                    Throw New ArgumentException("Assessor Number value is longer than 30 characters", AssessorNumber)
+                    Throw New ArgumentException("Assessor Number value is longer than 30 characters", NameOf(AssessorNumber))
                 End If
             Else
                 sAssessorNumber = AssessorNumber
@@ -271,7 +271,7 @@ End Module
                         .OriginalValue = CityName,
                         .NewValue = sCityName})
                 Else
-                    Throw New ArgumentException("City Name value is longer than 50 characters", CityName)
+                    Throw New ArgumentException("City Name value is longer than 50 characters", NameOf(CityName))
                 End If
             Else
                 sCityName = CityName

@@ -116,12 +116,13 @@ Partial Module modMain
     ''' Image-index row (FILEDDOC) with no converted document. The number is rebuilt exactly as
     ''' ProcessImages rebuilds it before looking it up under SCANFILE_FILED_DOC_KEY: trailing
     ''' letters stripped (each strip turns every "-" into "-0"), "TX0" back to "TX-", and "FD-" in
-    ''' front when no dash is left. For example "TX-12AB" gives "TX-0012" and "123A" "FD-123".
+    ''' front when no dash is left. For example "TX-12AB" gives "TX-0012" and "123A" "FD-123"; a
+    ''' number with no digits keeps its first character.
     ''' </summary>
     Public Sub CreateScanFileFiledDocument(reader As Object, con As SqlConnection, cmdDest As SqlCommand, logs As List(Of ConversionLog))
         Dim docNumber As String = GetDataField(reader, sImageDocumentNumField)
         Dim log As New ConversionLog With {.DocNumber = docNumber, .ConversionSection = ConversionSections.Documents.ToString}
-        While Not IsNumeric(docNumber.Substring(Len(docNumber) - 1))
+        While Len(docNumber) > 1 AndAlso Not IsNumeric(docNumber.Substring(Len(docNumber) - 1))
             docNumber = docNumber.Substring(0, Len(docNumber) - 1)
             If docNumber.Contains("-") Then docNumber = docNumber.Replace("-", "-0")
         End While

@@ -229,8 +229,9 @@ Public Class DocumentTests
     Public Sub MemosAppendToTheNotesAndLinkTheDocumentsTheyName()
         Dim db = DatabaseWithInstruments()
         Dim src = Source(
-            "deeds.csv", "2001-00001,DEED,WD,,,,,,," & vbLf & "2001-00005,DEED,WD,,,,,,," & vbLf,
-            "scmemos.csv", "2001-00001,FIRST LINE|SEE DOC # 01-0005 REC" & vbLf & "2001-00001,MORE" & vbLf & "2001-09999,LOST" & vbLf)
+            "deeds.csv", "2001-00001,DEED,WD,,,,,,," & vbLf & "2001-00005,DEED,WD,,,,,,," & vbLf & "2001-00007,DEED,WD,,,,,,," & vbLf,
+            "scmemos.csv", "2001-00001,FIRST LINE|SEE DOC # 01-0005 REC" & vbLf & "2001-00001,MORE" & vbLf & "2001-09999,LOST" & vbLf &
+                           "2001-00007," & New String("A"c, 4000) & vbLf & "2001-00007,BK 12 PG 3|" & New String("B"c, 100) & vbLf)
 
         RunConvert(db, src, "chkRecDocs", "chkConvMemos")
 
@@ -241,6 +242,29 @@ Public Class DocumentTests
                      Lines(db, "SELECT d.DocNumber, rd.DocNumber, r.RelatedDocNumber FROM RelatedDocs r JOIN Documents d ON d.DocID = r.DocID " &
                                "JOIN Documents rd ON rd.DocID = r.RelatedDocID"))
         Assert.Contains("Memo Data Not Converted, doc# not found: 2001-09999", TextLog())
+        ' Over 4096 characters in all, only the book/doc segment that fits is added.
+        Assert.Equal(New String("A"c, 4000) & Environment.NewLine & "BK 12 PG 3",
+                     Scalar(db, "SELECT Notes FROM Documents WHERE DocNumber = '2001-00007'"))
+    End Sub
+
+    <Fact>
+    Public Sub DeedLegalRowsRetryTheShortenedNumberAsADeed()
+        Dim db = DatabaseWithInstruments()
+        RunConvert(db, Source("deeds.csv", "2015-01234,DEED,WD,,,,,,," & vbLf), "chkRecDocs")
+        ' A deed legal row under the long form of the number, handed to ProcessLegalRecords.
+        Dim legal As New DataTable
+        legal.Columns.Add("DocNum")
+        legal.Columns.Add("LegalRemarks")
+        legal.Rows.Add("2015-001234", "LOT 4")
+        OnForm(Sub(f)
+                   Using con As New SqlClient.SqlConnection("Data Source=" & Server & ";Initial Catalog=" & db & ";Integrated Security=SSPI;"), row = legal.CreateDataReader()
+                       con.Open()
+                       row.Read()
+                       EvteNia.modMain.ProcessLegalRecords(row, con, New EvteNia.Status(1), New List(Of ConversionStorage.Domain.ConversionLog))
+                   End Using
+               End Sub)
+
+        Assert.Equal({"2015-01234|LOT 4"}, Lines(db, "SELECT d.DocNumber, l.Notes FROM Legals l JOIN Documents d ON d.DocID = l.DocID"))
     End Sub
 
 End Class

@@ -100,8 +100,10 @@ Public Class ImageTests
         Directory.CreateDirectory(Path.Combine(images, "Real Property"))
         File.WriteAllBytes(Path.Combine(images, "Real Property", "a.tif"), Tiff(0))
         File.WriteAllBytes(Path.Combine(images, "Real Property", "b.tif"), Tiff(255, 0, 255))
-        Dim source = SourceFolder("deeds.csv", "DocNum,Module,DocType,FileDate" & vbLf & "2020-0001,REC,WD,03/04/2020" & vbLf & "2020-0002,REC,WD,03/04/2020" & vbLf,
-                                  "ImageData.txt", "DocNum,DocType,DocDesc,ImageSubPath,ImageFiles" & vbLf & "2020-0001,WD,DEED,Real Property,a.tif;b.tif" & vbLf & "2020-0002,WD,DEED,Real Property," & vbLf)
+        File.WriteAllText(Path.Combine(images, "Real Property", "bad.tif"), "no image")
+        Dim source = SourceFolder("deeds.csv", "DocNum,Module,DocType,FileDate" & vbLf & "2020-0001,REC,WD,03/04/2020" & vbLf & "2020-0002,REC,WD,03/04/2020" & vbLf & "2020-0003,REC,WD,03/04/2020" & vbLf,
+                                  "ImageData.txt", "DocNum,DocType,DocDesc,ImageSubPath,ImageFiles" & vbLf & "2020-0001,WD,DEED,Real Property,a.tif;b.tif" & vbLf & "2020-0002,WD,DEED,Real Property," & vbLf &
+                                                   "2020-0003,WD,DEED,Real Property,bad.tif" & vbLf)
         RunImages(db, source, images, "", "radCopySkip", "chkRecDocs", "chkImages")
 
         Dim docID = Scalar(db, "SELECT DocID FROM Documents WHERE DocNumber = @p0", "2020-0001")
@@ -113,8 +115,11 @@ Public Class ImageTests
         Dim folder = Path.Combine(resources, "Images", "RECORDER", "2020", "03", "04")
         Assert.Equal({0.0F, 1.0F, 0.0F, 1.0F}, {1, 2, 3, 4}.Select(Function(i) Pages(Path.Combine(folder, "2020-0001-000" & i & ".tif")).Item2).ToArray())
         Assert.Equal(4, Directory.GetFiles(folder).Length)
-        ' A document whose index row names no file gets no image; a copy leaves the sources.
+        ' A document whose index row names no file gets no image, nor one whose file is no image
+        ' (that is logged against it); a copy leaves the sources.
         Assert.Equal(0, CInt(Scalar(db, "SELECT COUNT(*) FROM Images WHERE DocID <> @p0", docID)))
+        Assert.Equal({"2020-0003|Images|Exception occurred converting images"},
+                     Rows(db, "SELECT DocNumber, ConversionSection, Comment FROM ConversionLog WHERE Type = 'Exception'").Rows.Cast(Of DataRow)().Select(Function(r) String.Join("|", r.ItemArray)).ToArray())
         Assert.True(File.Exists(Path.Combine(images, "Real Property", "a.tif")) And File.Exists(Path.Combine(images, "Real Property", "b.tif")))
     End Sub
 
@@ -167,5 +172,20 @@ Public Class ImageTests
                          Rows.Cast(Of DataRow)().Select(Function(r) String.Join(" ", r.ItemArray)).ToArray())
         Assert.True(File.Exists(Path.Combine(resources, "Images", "LIENS", "2021", "05", "06", "TX-0012-0001.tif")))
         Assert.Equal(1.0F, Pages(Path.Combine(resources, "Images", "RECORDER", "2019", "07", "08", "R-7-0001.tif")).Item2)
+    End Sub
+
+    <Fact>
+    Public Sub SplitImagesLogsFilesThatAreNoImagesAndGoesOn()
+        Dim images = NewFolder(), dest = NewFolder()
+        File.WriteAllText(Path.Combine(images, "readme.txt"), "no image")
+        File.WriteAllBytes(Path.Combine(images, "scan"), Tiff(0))
+        File.WriteAllBytes(Path.Combine(images, "one.tif"), Tiff(0))
+        RunImages(NewDatabase(), SourceFolder(), images, dest, "radCopySkip", "chkSplitImages")
+
+        ' The text file is logged and left; a file without an extension keeps its whole name.
+        Assert.Equal({"one_0001.tif", "scan_0001.tif"}, Directory.GetFiles(dest).Select(Function(n) Path.GetFileName(n)).OrderBy(Function(n) n).ToArray())
+        Dim logFolder As String = Nothing
+        OnForm(Sub(f) logFolder = f.txtLogFolder.Text)
+        Assert.Contains("readme.txt. Unable to split image.", File.ReadAllText(Path.Combine(logFolder, "TestConversionLog.txt")))
     End Sub
 End Class
