@@ -154,17 +154,20 @@ Module modMain
         status = New Status(recCount)
         Dim dataReader As OdbcDataReader = odbcSelectCMD.executeReader
 
-        ' Cancel is checked before each row, so stopping leaves the rows already processed in
-        ' place.
-        Do While dataReader.Read And Not frmMain.CheckBoxCancel.Checked
-            status.incrementCount()
-            ProcessDeedRelatedDocs(dataReader, sqlDestConnection, status)
-        Loop
-        dataReader.Close()
-        currentCommand.Dispose()
-        odbcSelectCMD.Dispose()
-        odbcRecordCountCMD.Dispose()
-        count.Dispose()
+        Try
+            ' Cancel is checked before each row, so stopping leaves the rows already processed in
+            ' place.
+            Do While dataReader.Read And Not frmMain.CheckBoxCancel.Checked
+                status.incrementCount()
+                ProcessDeedRelatedDocs(dataReader, sqlDestConnection, status)
+            Loop
+        Finally
+            dataReader.Close()
+            currentCommand.Dispose()
+            odbcSelectCMD.Dispose()
+            odbcRecordCountCMD.Dispose()
+            count.Dispose()
+        End Try
     End Sub
 
 

@@ -805,20 +805,26 @@ Partial Module modMain
             ' VB And evaluates both sides, so Read still runs when cancel is already checked. That
             ' row is fetched but never passed to ProcessInstruments. Cancel is polled once per
             ' row, so a cancel takes effect between rows, never within one.
-            Do While rsOleDb.Read And Not (frmMain.CheckBoxCancel.Checked)
-                ProcessInstruments(rsOleDb, sqlDestConnection, statusDisplay)
+            Try
+                Do While rsOleDb.Read And Not (frmMain.CheckBoxCancel.Checked)
+                    ProcessInstruments(rsOleDb, sqlDestConnection, statusDisplay)
 
-            Loop
-            rsOleDb.Close()
+                Loop
+            Finally
+                rsOleDb.Close()
+            End Try
         Else
             rsODBC = cmdCopy.executeReader
             ' Same per-row cancel check as the OleDb branch. Read also runs here on the pass where
             ' cancel stops the loop.
-            Do While rsODBC.Read And Not (frmMain.CheckBoxCancel.Checked)
-                ProcessInstruments(rsODBC, sqlDestConnection, statusDisplay)
+            Try
+                Do While rsODBC.Read And Not (frmMain.CheckBoxCancel.Checked)
+                    ProcessInstruments(rsODBC, sqlDestConnection, statusDisplay)
 
-            Loop
-            rsODBC.Close()
+                Loop
+            Finally
+                rsODBC.Close()
+            End Try
         End If
         ' Only the commands are disposed here. The readers were closed above, and both connections
         ' stay as they were passed in.
