@@ -478,10 +478,14 @@ Partial Public Class CustomersValidator
     ''' field as read): Y/YES/T/TRUE/1 turn the flag on, anything else leaves it.
     ''' </summary>
     Public Sub setCredit(ByVal Credit As String)
-        setCredit(Credit IsNot Nothing AndAlso {"Y", "YES", "T", "TRUE", "1", "-1"}.Contains(Credit.Trim().ToUpper()))
+        setCredit(IsYes(Credit))
     End Sub
 
     Public Sub setDebit(ByVal Debit As String)
-        setDebit(Debit IsNot Nothing AndAlso {"Y", "YES", "T", "TRUE", "1", "-1"}.Contains(Debit.Trim().ToUpper()))
+        setDebit(IsYes(Debit))
     End Sub
+
+    Private Shared Function IsYes(ByVal flag As String) As Boolean
+        Return flag IsNot Nothing AndAlso {"Y", "YES", "T", "TRUE", "1", "-1"}.Contains(flag.Trim().ToUpper())
+    End Function
 End Class

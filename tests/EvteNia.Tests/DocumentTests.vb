@@ -47,13 +47,6 @@ Public Class DocumentTests
         Return Rows(db, sql).Rows.Cast(Of DataRow)().Select(Function(r) String.Join("|", r.ItemArray.Select(Function(v) Convert.ToString(v)))).ToArray()
     End Function
 
-    ''' <summary>The text log of the last run.</summary>
-    Private Function TextLog() As String
-        Dim folder As String = Nothing
-        OnForm(Sub(f) folder = f.txtLogFolder.Text)
-        Return File.ReadAllText(Path.Combine(folder, "TestConversionLog.txt"))
-    End Function
-
     ' A deed, a POA, a lis pendens and a plat (the last three MISC rows of the deed table).
     Private Const Deeds As String =
         "2001-00001,DEED,WD,03/15/1998,02:30:45P,03/01/1998,,,," & vbLf &
@@ -260,7 +253,7 @@ Public Class DocumentTests
         legal.Columns.Add("LegalRemarks")
         legal.Rows.Add("2015-001234", "LOT 4")
         OnForm(Sub(f)
-                   Using con As New SqlClient.SqlConnection("Data Source=" & Server & ";Initial Catalog=" & db & ";Integrated Security=SSPI;"), row = legal.CreateDataReader()
+                   Using con As New SqlClient.SqlConnection(Destination(db)), row = legal.CreateDataReader()
                        con.Open()
                        row.Read()
                        EvteNia.modMain.ProcessLegalRecords(row, con, New EvteNia.Status(1), New List(Of ConversionStorage.Domain.ConversionLog))

@@ -186,7 +186,7 @@ Public Class ImageTests
         Dim source = SourceFolder("advance.csv", "publicid,instrumentnumber,bookreel,pageframe,pages,imagedirectory" & vbLf & "scan1,2001,B12,34,2,\\192.168.1.5\Vol1\0005" & vbLf)
         EvteNia.modMain.bImageFileSplitFailed = False
         OnForm(Sub(f)
-                   Using src As New Odbc.OdbcConnection("Driver={Microsoft Text-Treiber (*.txt; *.csv)};dbq=" & source & "\"), dest As New SqlClient.SqlConnection("Data Source=" & Server & ";Initial Catalog=" & db & ";Integrated Security=SSPI;")
+                   Using src As New Odbc.OdbcConnection(TextSource(source)), dest As New SqlClient.SqlConnection(Destination(db))
                        src.Open()
                        dest.Open()
                        Dim reader = New Odbc.OdbcCommand("SELECT * FROM advance.csv", src).ExecuteReader()
@@ -211,8 +211,6 @@ Public Class ImageTests
 
         ' The text file is logged and left; a file without an extension keeps its whole name.
         Assert.Equal({"one_0001.tif", "scan_0001.tif"}, Directory.GetFiles(dest).Select(Function(n) Path.GetFileName(n)).OrderBy(Function(n) n).ToArray())
-        Dim logFolder As String = Nothing
-        OnForm(Sub(f) logFolder = f.txtLogFolder.Text)
-        Assert.Contains("readme.txt. Unable to split image.", File.ReadAllText(Path.Combine(logFolder, "TestConversionLog.txt")))
+        Assert.Contains("readme.txt. Unable to split image.", TextLog())
     End Sub
 End Class

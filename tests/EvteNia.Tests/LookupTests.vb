@@ -51,7 +51,7 @@ Public Class LookupTests
         ' Nothing else reads this table name.
         EvteNia.modMain.instrumentsMappingTable = "instmap.csv"
         Dim source = SourceFolder("instmap.csv", "OldCode,NewCode" & vbLf & "WDEED,WD" & vbLf & "QDEED," & vbLf)
-        Using con As New OdbcConnection("Driver={Microsoft Text-Treiber (*.txt; *.csv)};dbq=" & source & "\")
+        Using con As New OdbcConnection(TextSource(source))
             con.Open()
             Dim map = EvteNia.modMain.loadInstrumentsMappingFile(New OdbcCommand With {.Connection = con}, New OdbcDataAdapter)
             Assert.Equal({"WDEED|WD", "QDEED|"}, map.Select(Function(p) p.Key & "|" & p.Value))

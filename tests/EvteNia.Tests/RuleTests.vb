@@ -12,7 +12,7 @@ Public Class RuleTests
     <Fact>
     Public Sub FieldReadsGiveTrimmedTextOrNothingAndLogInvalidDates()
         Dim source = SourceFolder("fieldreads.csv", "DocNum,Blank,RecDate,BadDate" & vbLf & " 12 ,,01/02/2020 10:15:00,13/45/1998" & vbLf)
-        Using con As New OdbcConnection("Driver={Microsoft Text-Treiber (*.txt; *.csv)};dbq=" & source & "\")
+        Using con As New OdbcConnection(TextSource(source))
             con.Open()
             Using reader = New OdbcCommand("SELECT * FROM fieldreads.csv", con).ExecuteReader()
                 Assert.True(reader.Read())
@@ -62,7 +62,7 @@ Public Class RuleTests
         Dim db = NewDatabase()
         RunConvert(db, NewFolder()) ' no section ticked: Convert only creates its tables
         Rows(db, "INSERT INTO ConversionKey (DocID, DocumentID, Department, AttachmentID) VALUES (@p0, @p1, @p2, @p3)", 41, "L-100", "2", "Lien")
-        Using con As New SqlConnection("Data Source=" & Server & ";Initial Catalog=" & db & ";Integrated Security=SSPI;")
+        Using con As New SqlConnection(Destination(db))
             con.Open()
             Assert.Equal({41, 0, 0}, {GetKeyIdWithAttachment(con, "L-100", "Lien"), GetKeyIdWithAttachment(con, "L-100", "FBN"), GetKeyIdWithAttachment(con, "L-999", "Lien")})
         End Using

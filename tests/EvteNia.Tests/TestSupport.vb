@@ -100,8 +100,25 @@ Public Module TestSupport
         Return "t" & Guid.NewGuid().ToString("N").Substring(0, 12)
     End Function
 
+    ''' <summary>The program's connection string for destination db.</summary>
+    Public Function Destination(db As String) As String
+        Return "Data Source=" & Server & ";Initial Catalog=" & db & ";Integrated Security=SSPI;"
+    End Function
+
+    ''' <summary>The program's connection string for a source folder read through the text driver.</summary>
+    Public Function TextSource(source As String) As String
+        Return "Driver={Microsoft Text-Treiber (*.txt; *.csv)};dbq=" & source & "\"
+    End Function
+
+    ''' <summary>The text log of the last run.</summary>
+    Public Function TextLog() As String
+        Dim folder As String = Nothing
+        OnForm(Sub(f) folder = f.txtLogFolder.Text)
+        Return File.ReadAllText(Path.Combine(folder, "TestConversionLog.txt"))
+    End Function
+
     Public Function Rows(db As String, sql As String, ParamArray values() As Object) As DataTable
-        Using con As New SqlConnection("Data Source=" & Server & ";Initial Catalog=" & db & ";Integrated Security=SSPI;")
+        Using con As New SqlConnection(Destination(db))
             Dim cmd As New SqlCommand(sql, con)
             For i = 0 To values.Length - 1
                 cmd.Parameters.AddWithValue("@p" & i, values(i))
