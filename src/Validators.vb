@@ -2,9 +2,9 @@ Imports System.Data.SqlClient
 Imports ConversionStorage
 
 ' The validators the conversion routines use beside AssessorNumbersValidator, CitiesValidator and
-' CustomersValidator (modMain.18.vb), in the same pattern: setters store the value, setters that
-' take a log list truncate over-long text to the destination column's length and add a
-' ConversionLog, and Validate builds the Domain object.
+' CustomersValidator (modMain.ImageMovesStatusAndValidators.vb), in the same pattern: setters
+' store the value, setters that take a log list truncate over-long text to the destination
+' column's length and add a ConversionLog, and Validate builds the Domain object.
 
 ''' <summary>
 ''' Shared by the validators: cuts text to its column length.
