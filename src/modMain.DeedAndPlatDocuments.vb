@@ -192,7 +192,7 @@ Partial Module modMain
                 ConversionKeyProvider.StoreConversionKey(key)
                 docInstrument = docValidator.ValidateDocInstrument(newDocID)
                 DocumentInstruments.StoreDocumentInstrument(docInstrument)
-                GlobalMethods.InsertEventLogs(sqlDestConnection, newDocID, log.DocNumber, 1, 0)
+                GlobalMethods.InsertEventLogs(sqlDestConnection, newDocID, log.DocNumber, GlobalMethods.EventType.Migrated, 0)
             End If
 
             ' If the insert returned no rows, newDocID is still 0 and the logs are stored under ID
