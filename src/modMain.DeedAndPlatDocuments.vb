@@ -64,23 +64,23 @@ Partial Module modMain
             status.incrementCount()
 
             Dim iDocNumber As String = GetDataField(drc, sDocNumberField)
-            Dim departmentIDField As String = GetDataField(drc, deedModuleField)
-            Dim instumentCodeField As String = GetDataField(drc, docInstCodeField)
+            Dim deedModule As String = GetDataField(drc, deedModuleField)
+            Dim instrumentCode As String = GetDataField(drc, docInstCodeField)
 
-            If Not departmentIDField.Equals("MISC") Then
+            If Not deedModule.Equals("MISC") Then
                 ProcessDeedDocumentRecords(drc, sqlDestConnection, documentCreateCmd, status, logs, instMap)
             Else
-                If String.IsNullOrEmpty(instumentCodeField) Then
+                If String.IsNullOrEmpty(instrumentCode) Then
                     Console.WriteLine(iDocNumber + " Null Doc Type")
                 End If
 
-                If (departmentIDField.Equals("MISC") And instumentCodeField.StartsWith("DD-2")) Then
+                If (deedModule.Equals("MISC") And instrumentCode.StartsWith("DD-2")) Then
 
-                ElseIf (departmentIDField.Equals("MISC") Or instumentCodeField.Contains("POA")) And IsPOADocument(conSrc, sqlDestConnection, drc, status, iDocNumber) Then
+                ElseIf (deedModule.Equals("MISC") Or instrumentCode.Contains("POA")) And IsPOADocument(conSrc, sqlDestConnection, drc, status, iDocNumber) Then
                     Continue While
-                ElseIf (departmentIDField.Equals("MISC") Or instumentCodeField.Contains("LP")) And IsLisPendenDocument(conSrc, sqlDestConnection, drc, status, iDocNumber) Then
+                ElseIf (deedModule.Equals("MISC") Or instrumentCode.Contains("LP")) And IsLisPendenDocument(conSrc, sqlDestConnection, drc, status, iDocNumber) Then
                     Continue While
-                ElseIf (departmentIDField.Equals("MISC") And IsPlatDocument(conSrc, sqlDestConnection, drc, status, iDocNumber)) Then
+                ElseIf (deedModule.Equals("MISC") And IsPlatDocument(conSrc, sqlDestConnection, drc, status, iDocNumber)) Then
                     Continue While
                 Else
                     ProcessDeedDocumentRecords(drc, sqlDestConnection, documentCreateCmd, status, logs, instMap)
