@@ -188,7 +188,7 @@ Partial Module modMain
         Dim dd214Log As New ConversionLog
 
         Dim sqlSrcStr As String
-        Dim LogReference As String = String.Empty
+        Dim tableName As String = String.Empty
 
         Dim recCount As Integer = 0
 
@@ -201,9 +201,9 @@ Partial Module modMain
 
         Dim imDictionary As Dictionary(Of String, String) = Nothing
 
-        LogReference = dd214DocumentsTable
+        tableName = dd214DocumentsTable
         sqlSrcStr = "SELECT * " &
-            "FROM " & LogReference
+            "FROM " & tableName
 
         srcCmd.CommandText = sqlSrcStr
 
@@ -213,7 +213,7 @@ Partial Module modMain
         ' unchecked, COUNT(*) is used. Otherwise the whole table is read into memory just to count
         ' its rows.
         If ApplicationDeployment.IsNetworkDeployed = True Or frmMain.chkDataTable.Checked = False Then
-            odbcSelectCmd.CommandText = "SELECT COUNT(*) FROM " & LogReference
+            odbcSelectCmd.CommandText = "SELECT COUNT(*) FROM " & tableName
             ' Appending "" turns a Nothing result into an empty string, so Val yields 0 instead of
             ' throwing.
             recCount = Val(odbcSelectCmd.ExecuteScalar & "")
