@@ -187,7 +187,7 @@ Partial Module modMain
     End Sub
 
     Public Sub ConvertFBNDocuments(ByVal conSrc As Object, ByVal sqlDestConnection As SqlClient.SqlConnection)
-        Dim sqlSelectCmd As New SqlClient.SqlCommand()
+        Dim sqlDestCmd As New SqlClient.SqlCommand()
         Dim status As Status
         Dim logsList As New List(Of ConversionLog)
         Dim log As New ConversionLog()
@@ -196,7 +196,7 @@ Partial Module modMain
         Dim ds As New DataTable
         Dim strTable As String = String.Empty
         Dim strSelect As String
-        Dim deedDataReader As Odbc.OdbcDataReader
+        Dim fbnDataReader As Odbc.OdbcDataReader
         Dim totalRowCount As Integer = 0
 
         cmd = New Odbc.OdbcCommand
@@ -205,7 +205,7 @@ Partial Module modMain
 
         cmd.Connection = conSrc
         cmdCount.Connection = conSrc
-        sqlSelectCmd.Connection = sqlDestConnection
+        sqlDestCmd.Connection = sqlDestConnection
 
         ' Passed through as Nothing because source and destination instrument codes match.
         Dim instMap As Dictionary(Of String, String) = Nothing   'not set up since instrument codes are identical
@@ -233,17 +233,17 @@ Partial Module modMain
         End If
 
         status = New Status(totalRowCount)
-        deedDataReader = cmd.executeReader
+        fbnDataReader = cmd.executeReader
 
         ' Cancel is checked only between rows, so a row already being processed always finishes.
-        Do While deedDataReader.Read() And Not frmMain.CheckBoxCancel.Checked
+        Do While fbnDataReader.Read() And Not frmMain.CheckBoxCancel.Checked
             status.incrementCount()
-            ProcessFBNDocumentRecords(deedDataReader, sqlDestConnection, sqlSelectCmd, status, logsList, instMap)
+            ProcessFBNDocumentRecords(fbnDataReader, sqlDestConnection, sqlDestCmd, status, logsList, instMap)
         Loop
-        deedDataReader.Close()
+        fbnDataReader.Close()
 
         'clean up
-        sqlSelectCmd.Dispose()
+        sqlDestCmd.Dispose()
         cmd.Dispose()
         cmdCount.Dispose()
 
