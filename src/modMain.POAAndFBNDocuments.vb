@@ -29,7 +29,7 @@ Partial Module modMain
             .ConversionSection = ConversionSections.Documents.ToString
         }
         Dim document As Document
-        Dim documentTypeID As String = String.Empty
+        Dim instrumentCode As String = String.Empty
         Dim instTypeCode As String = String.Empty
         Dim instTypeID As Integer = 0
         Dim documentNumber As String = "Unknown"
@@ -64,23 +64,23 @@ Partial Module modMain
             End If
 
             'changed to look up the instrument type as DocInstCode (not descriptor)
-            documentTypeID = cleanText(GetDataField(dataReader, docInstCodeField), logsList, log)
+            instrumentCode = cleanText(GetDataField(dataReader, docInstCodeField), logsList, log)
             ' A result of 0 means the code was not found. The lookup tries the POA row's code,
             ' then the deed row's code, then POA_DEFAULT_TYPE.
-            instTypeID = GetInstIDByCode(sqlDestConnection, documentTypeID)
+            instTypeID = GetInstIDByCode(sqlDestConnection, instrumentCode)
             If instTypeID = 0 Then
-                documentTypeID = GetDataField(deedDataReader, docInstCodeField)
-                documentTypeID = cleanText(documentTypeID, logsList, log)
-                instTypeID = GetInstIDByCode(sqlDestConnection, documentTypeID)
+                instrumentCode = GetDataField(deedDataReader, docInstCodeField)
+                instrumentCode = cleanText(instrumentCode, logsList, log)
+                instTypeID = GetInstIDByCode(sqlDestConnection, instrumentCode)
                 If instTypeID = 0 Then
                     'we have a POA but that does not have any POA code, and does not exist in the deed table.
                     'set it to default POA code
-                    documentTypeID = POA_DEFAULT_TYPE
-                    instTypeID = GetInstIDByCode(sqlDestConnection, documentTypeID)
+                    instrumentCode = POA_DEFAULT_TYPE
+                    instTypeID = GetInstIDByCode(sqlDestConnection, instrumentCode)
                 End If
             End If
 
-            documentsValidator.setInstrumentCode(sqlDestConnection, documentTypeID, logsList, log)
+            documentsValidator.setInstrumentCode(sqlDestConnection, instrumentCode, logsList, log)
 
             'get the Department. For deeds and mortgages, it is always 1 (Real Estate).
             departmentID = 1
@@ -176,7 +176,7 @@ Partial Module modMain
         Catch ex As Exception
             'this is a bad 'un so report it and write any log records
             StoreLogs(logsList, 0)
-            WriteConversionLog(0, log.DocNumber, instTypeCode, documentTypeID, ex.Message,
+            WriteConversionLog(0, log.DocNumber, instTypeCode, instrumentCode, ex.Message,
                                If(ex.InnerException IsNot Nothing, ex.InnerException.ToString(), String.Empty),
                                "Exception occurred creating POA document record",
                                ConversionSections.Documents.ToString(),
