@@ -139,7 +139,7 @@ Partial Module modMain
                 Dim DocumentInstrument As DocumentInstrument = validator.ValidateDocInstrument(docId)
                 DocumentInstruments.StoreDocumentInstrument(DocumentInstrument)
                 ProcessBurialParties(docId, docNumber, dataReader, sqlDestConnection, status, New List(Of ConversionLog))
-                InsertEventLogs(sqlDestConnection, docId, log.DocNumber, 1, 0)
+                InsertEventLogs(sqlDestConnection, docId, log.DocNumber, EventType.Migrated, 0)
             End If
             ' The caller's list is flushed and cleared per document, so each record's logs carry
             ' only its own DocID.

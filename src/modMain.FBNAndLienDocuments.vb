@@ -122,7 +122,7 @@ Partial Module modMain
 
                 ProcessFBNBusName(dataReader, sqlDestConnection, status, New List(Of ConversionStorage.Domain.ConversionLog))
 
-                GlobalMethods.InsertEventLogs(sqlDestConnection, documentID, logEntry.DocNumber, 1, 0)
+                GlobalMethods.InsertEventLogs(sqlDestConnection, documentID, logEntry.DocNumber, GlobalMethods.EventType.Migrated, 0)
             End If
             ' logsList is shared across calls. If the insert returned 0, documentID is still 0, so
             ' these logs are stored against 0. Clearing the list keeps them out of the next

@@ -115,7 +115,7 @@ Partial Module modMain
                 Dim instDoc As ConversionStorage.Domain.DocumentInstrument = documentsValidator.ValidateDocInstrument(newDocID)
                 ProcessLegalDescription(newDocID, GetDataField(dataReader, "LegalDesc1"), sqlDestConnection, status, New List(Of ConversionStorage.Domain.ConversionLog))
                 ConversionStorage.DataController.DocumentInstruments.StoreDocumentInstrument(instDoc)
-                InsertEventLogs(sqlDestConnection, newDocID, newRef.DocNumber, 1, 0)
+                InsertEventLogs(sqlDestConnection, newDocID, newRef.DocNumber, GlobalMethods.EventType.Migrated, 0)
             End If
 
             ' newDocID is still 0 when the insert added no row, so those logs carry 0. The list is
