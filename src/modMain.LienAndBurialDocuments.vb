@@ -16,7 +16,7 @@ Partial Module modMain
             .ConversionSection = ConversionSections.Documents.ToString
             }
 
-        Dim ayDocDef As String = String.Empty
+        Dim instCode As String = String.Empty
         Dim dataReference As String = String.Empty
         Dim instID As Integer = 0
 
@@ -45,20 +45,20 @@ Partial Module modMain
             End If
 
             If instMap.ContainsKey(sDocNumber) Then
-                ayDocDef = instMap(sDocNumber)
+                instCode = instMap(sDocNumber)
             End If
 
-            instID = GetInstIDByCode(sqlDestConnection, ayDocDef)
+            instID = GetInstIDByCode(sqlDestConnection, instCode)
 
             ' An unmapped or unknown code gives an ID of 0, so the lien default type is used
             ' instead. The ID is looked up again below so it matches the code actually used.
             If instID = 0 Then
-                ayDocDef = LIEN_DEFAULT_TYPE
+                instCode = LIEN_DEFAULT_TYPE
             End If
 
-            documentsValidator.setInstrumentCode(sqlDestConnection, ayDocDef, logsList, newRef)
+            documentsValidator.setInstrumentCode(sqlDestConnection, instCode, logsList, newRef)
 
-            instID = GetInstIDByCode(sqlDestConnection, ayDocDef)
+            instID = GetInstIDByCode(sqlDestConnection, instCode)
 
             ' Lien documents are always filed under department 2, and the conversion key stores
             ' the same value.
@@ -135,7 +135,7 @@ Partial Module modMain
             ' stop the batch loop in the caller. The record's logs are stored under no document,
             ' so none is left for the next record.
             StoreLogs(logsList, 0)
-            WriteConversionLog(GlobalMethods.EventType.Exception, newRef.DocNumber, dataReference, ayDocDef,
+            WriteConversionLog(GlobalMethods.EventType.Exception, newRef.DocNumber, dataReference, instCode,
                                                      ex.Message,
                                                      If(ex.InnerException IsNot Nothing, ex.InnerException.ToString(), String.Empty),
                                                      "Exception occurred creating lis penden document record",
