@@ -135,7 +135,7 @@ Partial Module modMain
             ' stop the batch loop in the caller. The record's logs are stored under no document,
             ' so none is left for the next record.
             StoreLogs(logsList, 0)
-            WriteConversionLog(GlobalMethods.EventType.Exception, newRef.DocNumber, dataReference, instCode,
+            WriteConversionLog(0, newRef.DocNumber, dataReference, instCode,
                                                      ex.Message,
                                                      If(ex.InnerException IsNot Nothing, ex.InnerException.ToString(), String.Empty),
                                                      "Exception occurred creating lis penden document record",
