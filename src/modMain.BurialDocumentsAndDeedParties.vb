@@ -26,7 +26,7 @@ Partial Module modMain
 
         Dim prefix As String = String.Empty
         Dim instCode As String = String.Empty
-        Dim documentId As Integer = 0
+        Dim instID As Integer = 0
         Dim docNumber As String
 
         Try
@@ -49,7 +49,7 @@ Partial Module modMain
 
             validator.setInstrumentCode(sqlDestConnection, "BUR", logsList, log)
 
-            documentId = GetInstIDByCode(sqlDestConnection, instCode)
+            instID = GetInstIDByCode(sqlDestConnection, instCode)
 
             Dim dep As Integer = 3 'Old Records
             validator.setDepartmentID(dep)
