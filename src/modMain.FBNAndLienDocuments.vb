@@ -220,7 +220,7 @@ Partial Module modMain
         Dim srcTable As New DataTable
         Dim sqlCmd As New SqlCommand
         Dim srcCmd As Object
-        Dim sqlDestCmd As Object
+        Dim countCmd As Object
         Dim dataAdapter As Object
         Dim listQuery As String = String.Empty
         Dim logsList As New List(Of ConversionStorage.Domain.ConversionLog)
@@ -241,14 +241,14 @@ Partial Module modMain
         Dim instCodeID As Integer
 
         srcCmd = New OdbcCommand
-        sqlDestCmd = New OdbcCommand
+        countCmd = New OdbcCommand
         dataAdapter = New OdbcDataAdapter
 
         sourceFileName = lienEntriesTable
 
         srcCmd.Connection = conSrc
         ' This command runs against the source connection, not the destination.
-        sqlDestCmd.Connection = conSrc
+        countCmd.Connection = conSrc
         sqlCmd.Connection = sqlDestConnection
 
         ' The ORDER BY is required because the dedupe loop below only detects duplicates that sit
@@ -260,11 +260,11 @@ Partial Module modMain
         ' is run. Otherwise the whole table is loaded just to count rows for the progress bar,
         ' with no command timeout.
         If System.Deployment.Application.ApplicationDeployment.IsNetworkDeployed = True Or frmMain.chkDataTable.Checked = False Then
-            sqlDestCmd.CommandText = "SELECT COUNT(*) FROM " & sourceFileName
+            countCmd.CommandText = "SELECT COUNT(*) FROM " & sourceFileName
 
             ' Appending "" turns a null or DBNull result into an empty string, so Val returns 0
             ' instead of throwing.
-            runningCount = Val(sqlDestCmd.ExecuteScalar & "")
+            runningCount = Val(countCmd.ExecuteScalar & "")
 
         Else
             dataAdapter.SelectCommand = srcCmd
@@ -363,7 +363,7 @@ Partial Module modMain
         End While
         dataReader.Close()
         srcCmd.Dispose()
-        sqlDestCmd.Dispose()
+        countCmd.Dispose()
         dataAdapter.Dispose()
 
         sqlCmd.Dispose()
@@ -380,9 +380,9 @@ Partial Module modMain
                             ByVal sqlDestConnection As SqlClient.SqlConnection)
 
         Dim srcTable As New DataTable
-        Dim selectCmd As New SqlClient.SqlCommand
+        Dim cmdDest As New SqlClient.SqlCommand
         Dim cmdSrc As Object
-        Dim cmdDest As Object
+        Dim cmdCount As Object
         Dim dataAdapter As Object
         Dim logsList As New List(Of ConversionStorage.Domain.ConversionLog)
         Dim singleLog As New ConversionStorage.Domain.ConversionLog
@@ -394,14 +394,14 @@ Partial Module modMain
         Dim lienTypeMapping As Dictionary(Of String, String)
 
         cmdSrc = New OdbcCommand
-        cmdDest = New OdbcCommand
+        cmdCount = New OdbcCommand
         dataAdapter = New OdbcDataAdapter
 
         cmdSrc.Connection = conSrc
-        cmdDest.Connection = conSrc
+        cmdCount.Connection = conSrc
 
 
-        selectCmd.Connection = sqlDestConnection
+        cmdDest.Connection = sqlDestConnection
 
         ' The full pass over the entries table has to finish before documents are read, because
         ' every document row looks up its type in this map.
@@ -416,9 +416,9 @@ Partial Module modMain
         ' Same as the entries table: either a COUNT(*) query or a full load, used only to size the
         ' progress status.
         If System.Deployment.Application.ApplicationDeployment.IsNetworkDeployed = True Or frmMain.chkDataTable.Checked = False Then
-            cmdDest.CommandText = "SELECT COUNT(*) FROM " & sourceTableName
+            cmdCount.CommandText = "SELECT COUNT(*) FROM " & sourceTableName
 
-            runningCount = Val(cmdDest.ExecuteScalar & "")
+            runningCount = Val(cmdCount.ExecuteScalar & "")
 
         Else
 
@@ -436,14 +436,14 @@ Partial Module modMain
 
         While dataReader.Read And Not frmMain.CheckBoxCancel.Checked
             progressStatus.incrementCount()
-            ProcessLienDocumentRecords(dataReader, sqlDestConnection, selectCmd, progressStatus, logsList, lienTypeMapping)
+            ProcessLienDocumentRecords(dataReader, sqlDestConnection, cmdDest, progressStatus, logsList, lienTypeMapping)
         End While
 
         dataReader.Close()
-        selectCmd.Dispose()
+        cmdDest.Dispose()
 
         cmdSrc.Dispose()
-        cmdDest.Dispose()
+        cmdCount.Dispose()
 
     End Sub
 
