@@ -307,7 +307,7 @@ Partial Module modMain
     ''' </summary>
     Public Sub ConvertFBNOwners(conSrc As Object, sqlDestConnection As SqlConnection)
         Dim conData As Object
-        Dim conReader As Object
+        Dim cmdCount As Object
         Dim sConDataAccess As String
         Dim da As Object
         Dim sqlUpdCmd As New SqlCommand
@@ -327,11 +327,11 @@ Partial Module modMain
         sTableName = fbnNamesTable
         ' Create connections
         conData = New Odbc.OdbcCommand
-        conReader = New Odbc.OdbcCommand
+        cmdCount = New Odbc.OdbcCommand
         da = New Odbc.OdbcDataAdapter
 
         conData.Connection = conSrc
-        conReader.Connection = conSrc
+        cmdCount.Connection = conSrc
 
         sqlUpdCmd.Connection = sqlDestConnection
         ' ***** Move clerk related records into new database
@@ -342,9 +342,9 @@ Partial Module modMain
 
         ' ******* GET record count  *******
         If System.Deployment.Application.ApplicationDeployment.IsNetworkDeployed Or frmMain.chkDataTable.Checked = False Then
-            conReader.CommandText = "SELECT COUNT(*) FROM " & sTableName
+            cmdCount.CommandText = "SELECT COUNT(*) FROM " & sTableName
             ' Appending "" turns a null count into an empty string, which Val reads as 0.
-            iRecCount = Val(conReader.ExecuteScalar() & "")
+            iRecCount = Val(cmdCount.ExecuteScalar() & "")
         Else
             da.SelectCommand = conData
             da.SelectCommand.CommandTimeout = 0 ' no timeout
@@ -367,7 +367,7 @@ Partial Module modMain
             odbcReader.Close()
             conData.Dispose()
             sqlUpdCmd.Dispose()
-            conReader.Dispose()
+            cmdCount.Dispose()
             da.Dispose()
         End Try
 
