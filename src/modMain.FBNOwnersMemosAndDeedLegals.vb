@@ -106,7 +106,7 @@ Partial Module modMain
     Public Sub ConvertMemoData(ByVal conSrc As Object, ByVal sqlDestConnection As SqlConnection)
         'this code reads the source table and moves it to a SqlServer table 
         Dim lDataTable As New DataTable
-        Dim cmdArizona As New SqlCommand
+        Dim sqlDestCommand As New SqlCommand
         Dim sSqlSrc As String = String.Empty
         Dim logsList As New List(Of ConversionLog)
         Dim lRecCnt As Integer = 0
@@ -122,7 +122,7 @@ Partial Module modMain
 
         srcCmd.Connection = conSrc
         srcCnt.Connection = conSrc
-        cmdArizona.Connection = sqlDestConnection
+        sqlDestCommand.Connection = sqlDestConnection
 
         sSqlSrc = "SELECT * FROM " & strTable
         srcCmd.CommandText = sSqlSrc
@@ -163,7 +163,7 @@ Partial Module modMain
             .Close()
         End With
         srcCmd.Dispose()
-        cmdArizona.Dispose()
+        sqlDestCommand.Dispose()
         Exit Sub
 
 
@@ -398,7 +398,7 @@ Partial Module modMain
     Public Sub ConvertDeedLegals(ByVal conSrc As Object, ByVal sqlDestConnection As SqlConnection)
         'this code reads the source table and moves it to a SqlServer table 
         Dim lDataTable As New DataTable
-        Dim cmdArizona As New SqlCommand
+        Dim sqlDestCommand As New SqlCommand
         Dim sSqlSrc As String = String.Empty
         Dim logsList As New List(Of ConversionLog)
         Dim lRecCnt As Integer = 0
@@ -414,7 +414,7 @@ Partial Module modMain
 
         srcCmd.Connection = conSrc
         srcCnt.Connection = conSrc
-        cmdArizona.Connection = sqlDestConnection
+        sqlDestCommand.Connection = sqlDestConnection
 
         sSqlSrc = "SELECT * FROM " & strTable
         srcCmd.CommandText = sSqlSrc
@@ -449,7 +449,7 @@ Partial Module modMain
             .Close()
         End With
         srcCmd.Dispose()
-        cmdArizona.Dispose()
+        sqlDestCommand.Dispose()
         Exit Sub
     End Sub
     ''' <summary>
