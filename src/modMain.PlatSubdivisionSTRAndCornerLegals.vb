@@ -12,7 +12,7 @@ Partial Module modMain
     ''' </summary>
     Public Sub ConvertPlatSubDivLegals(conSrc As Object, sqlDestConnection As SqlConnection)
 
-        Dim tblCustomers = New DataTable
+        Dim tblSource = New DataTable
         Dim sqlDestCommand = New SqlCommand
         Dim sSourceSQL As String = String.Empty
         Dim conversionLogs As New List(Of ConversionLog)()
@@ -20,7 +20,7 @@ Partial Module modMain
         Dim sourceTable As String = String.Empty
 
         ' These are declared as Object, so their members are late bound.
-        Dim cmCustomers As Object = New OdbcCommand
+        Dim cmSource As Object = New OdbcCommand
         Dim cmCount As Object = New OdbcCommand
         Dim Adapter As Object = New OdbcDataAdapter
 
@@ -31,7 +31,7 @@ Partial Module modMain
         LoadSubDivTranFile(conSrc)
 
         'Set the connection for the commands
-        cmCustomers.Connection = conSrc
+        cmSource.Connection = conSrc
         cmCount.Connection = conSrc
         sqlDestCommand.Connection = sqlDestConnection
 
@@ -39,7 +39,7 @@ Partial Module modMain
         sSourceSQL = "SELECT * FROM " + sourceTable
 
         'Prepare the source command for getting a filtered record list.
-        cmCustomers.CommandText = sSourceSQL
+        cmSource.CommandText = sSourceSQL
 
         'if running from click once deployment then use the count query
         'if not then base selection on chkDataTable
@@ -50,19 +50,19 @@ Partial Module modMain
             numRecords = Val(cmCount.ExecuteScalar & "")
         Else
             'Get the record count using a quicker method but not selective to the filter.
-            Adapter.SelectCommand = cmCustomers
-            ' A timeout of 0 means no limit. It is set on cmCustomers itself, so it also applies
+            Adapter.SelectCommand = cmSource
+            ' A timeout of 0 means no limit. It is set on cmSource itself, so it also applies
             ' to the reader opened below, but only on this branch.
             Adapter.SelectCommand.CommandTimeout = 0
             ' This loads every source row into memory just to count them, and the query runs again
             ' for the reader below. The count only feeds the Status progress total.
-            Adapter.Fill(tblCustomers)
-            numRecords = tblCustomers.Rows.Count
+            Adapter.Fill(tblSource)
+            numRecords = tblSource.Rows.Count
         End If
 
         Dim currentStatus = New Status(numRecords)
 
-        myReader = cmCustomers.executeReader()
+        myReader = cmSource.executeReader()
 
         ' And, unlike AndAlso, evaluates both operands, so Read runs before the cancel box is
         ' checked. A cancel therefore advances the reader past one row that is then never
@@ -76,7 +76,7 @@ Partial Module modMain
 
         'The reader and the database connections are closed
         myReader.Close()
-        cmCustomers.Dispose()
+        cmSource.Dispose()
         sqlDestCommand.Dispose()
 
     End Sub
@@ -168,14 +168,14 @@ Partial Module modMain
 
     Public Sub ConvertPlatSTRLegals(conSrc As Object, sqlDestConnection As SqlConnection)
 
-        Dim tblCustomers = New DataTable
+        Dim tblSource = New DataTable
         Dim sqlDestCommand = New SqlCommand
         Dim sSourceSQL As String = String.Empty
         Dim conversionLogs As New List(Of ConversionLog)()
         Dim numRecords = 0
         Dim sourceTable As String = String.Empty
 
-        Dim cmCustomers As Object = New OdbcCommand
+        Dim cmSource As Object = New OdbcCommand
         Dim cmCount As Object = New OdbcCommand
         Dim Adapter As Object = New OdbcDataAdapter
 
@@ -183,7 +183,7 @@ Partial Module modMain
         sourceTable = platsSecTwnRngTable
 
         'Set the connection for the commands
-        cmCustomers.Connection = conSrc
+        cmSource.Connection = conSrc
         cmCount.Connection = conSrc
         sqlDestCommand.Connection = sqlDestConnection
 
@@ -191,7 +191,7 @@ Partial Module modMain
         sSourceSQL = "SELECT * FROM " + sourceTable
 
         'Prepare the source command for getting a filtered record list.
-        cmCustomers.CommandText = sSourceSQL
+        cmSource.CommandText = sSourceSQL
 
         'if running from click once deployment then use the count query
         'if not then base selection on chkDataTable
@@ -200,15 +200,15 @@ Partial Module modMain
             numRecords = Val(cmCount.ExecuteScalar & "")
         Else
             'Get the record count using a quicker method but not selective to the filter.
-            Adapter.SelectCommand = cmCustomers
+            Adapter.SelectCommand = cmSource
             Adapter.SelectCommand.CommandTimeout = 0
-            Adapter.Fill(tblCustomers)
-            numRecords = tblCustomers.Rows.Count
+            Adapter.Fill(tblSource)
+            numRecords = tblSource.Rows.Count
         End If
 
         Dim currentStatus = New Status(numRecords)
 
-        myReader = cmCustomers.executeReader()
+        myReader = cmSource.executeReader()
 
         While myReader.Read() And frmMain.CheckBoxCancel.Checked = False
 
@@ -219,7 +219,7 @@ Partial Module modMain
 
         'The reader and the database connections are closed
         myReader.Close()
-        cmCustomers.Dispose()
+        cmSource.Dispose()
         sqlDestCommand.Dispose()
 
     End Sub
@@ -305,14 +305,14 @@ Partial Module modMain
 
     Public Sub ConvertCornerLegals(conSrc As Object, sqlDestConnection As SqlConnection)
 
-        Dim tblCustomers = New DataTable
+        Dim tblSource = New DataTable
         Dim sqlDestCommand = New SqlCommand
         Dim sSourceSQL As String = String.Empty
         Dim conversionLogs As New List(Of ConversionLog)()
         Dim numRecords = 0
         Dim sourceTable As String = String.Empty
 
-        Dim cmCustomers As Object = New OdbcCommand
+        Dim cmSource As Object = New OdbcCommand
         Dim cmCount As Object = New OdbcCommand
         Dim Adapter As Object = New OdbcDataAdapter
 
@@ -320,7 +320,7 @@ Partial Module modMain
         sourceTable = cornerLegalTable
 
         'Set the connection for the commands
-        cmCustomers.Connection = conSrc
+        cmSource.Connection = conSrc
         cmCount.Connection = conSrc
         sqlDestCommand.Connection = sqlDestConnection
 
@@ -328,7 +328,7 @@ Partial Module modMain
         sSourceSQL = "SELECT * FROM " + sourceTable
 
         'Prepare the source command for getting a filtered record list.
-        cmCustomers.CommandText = sSourceSQL
+        cmSource.CommandText = sSourceSQL
 
         'if running from click once deployment then use the count query
         'if not then base selection on chkDataTable
@@ -337,15 +337,15 @@ Partial Module modMain
             numRecords = Val(cmCount.ExecuteScalar & "")
         Else
             'Get the record count using a quicker method but not selective to the filter.
-            Adapter.SelectCommand = cmCustomers
+            Adapter.SelectCommand = cmSource
             Adapter.SelectCommand.CommandTimeout = 0
-            Adapter.Fill(tblCustomers)
-            numRecords = tblCustomers.Rows.Count
+            Adapter.Fill(tblSource)
+            numRecords = tblSource.Rows.Count
         End If
 
         Dim currentStatus = New Status(numRecords)
 
-        myReader = cmCustomers.executeReader()
+        myReader = cmSource.executeReader()
 
         While myReader.Read() And frmMain.CheckBoxCancel.Checked = False
 
@@ -356,7 +356,7 @@ Partial Module modMain
 
         'The reader and the database connections are closed
         myReader.Close()
-        cmCustomers.Dispose()
+        cmSource.Dispose()
         sqlDestCommand.Dispose()
 
     End Sub
