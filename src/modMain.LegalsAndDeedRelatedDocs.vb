@@ -118,7 +118,7 @@ Module modMain
         'Set up OdbcCommand object
         Dim tblDeedRelated As New DataTable
         Dim currentCommand As New SqlCommand
-        Dim odbcSelectCMD, odbcRecordCountCMD, count As Object
+        Dim odbcSelectCMD, odbcRecordCountCMD, odbcAdapter As Object
         Dim TableName As String = String.Empty
         Dim strSQL As String
         Dim recCount As Integer = 0
@@ -126,7 +126,7 @@ Module modMain
 
         odbcSelectCMD = New OdbcCommand
         odbcRecordCountCMD = New OdbcCommand
-        count = New OdbcDataAdapter
+        odbcAdapter = New OdbcDataAdapter
         TableName = deedDocumentsTable
         odbcSelectCMD.Connection = conSrc
         odbcRecordCountCMD.Connection = conSrc
@@ -145,9 +145,9 @@ Module modMain
             ' of failing.
             recCount = CInt(Val(odbcRecordCountCMD.ExecuteScalar & ""))
         Else
-            count.SelectCommand = odbcSelectCMD
-            count.SelectCommand.CommandTimeout = 0
-            count.Fill(tblDeedRelated)
+            odbcAdapter.SelectCommand = odbcSelectCMD
+            odbcAdapter.SelectCommand.CommandTimeout = 0
+            odbcAdapter.Fill(tblDeedRelated)
             recCount = tblDeedRelated.Rows.Count
         End If
 
@@ -166,7 +166,7 @@ Module modMain
             currentCommand.Dispose()
             odbcSelectCMD.Dispose()
             odbcRecordCountCMD.Dispose()
-            count.Dispose()
+            odbcAdapter.Dispose()
         End Try
     End Sub
 
