@@ -30,7 +30,7 @@ Partial Module modMain
         Dim sAttachmentID As String = String.Empty
         Dim sFileName As String = String.Empty
         Dim sDocType As String = String.Empty
-        Dim oddInstruments As String
+        Dim sFiledDate As String
         Dim iInstID As Integer = 0
         Dim sDocRef As String
 
@@ -65,14 +65,14 @@ Partial Module modMain
 
 
             'Filed Date  * pass it to pasrsedatetime to return value recdate
-            oddInstruments = GlobalMethods.GetDataField(dataReader, filedDateField)
+            sFiledDate = GlobalMethods.GetDataField(dataReader, filedDateField)
 
             Dim recDate As System.DateTime = Nothing
             ' A bad filed date does not abort the record. The recording date falls back to
             ' DEFAULT_DATE and an Invalid_Date entry keeps the raw text.
             Try
-                If Not String.IsNullOrEmpty(oddInstruments) Then
-                    recDate = GlobalMethods.ParseDateTime(oddInstruments, "RecDate", logsList, newDocumentLog)
+                If Not String.IsNullOrEmpty(sFiledDate) Then
+                    recDate = GlobalMethods.ParseDateTime(sFiledDate, "RecDate", logsList, newDocumentLog)
                     docValidator.setRecordingDateTime(recDate, DEFAULT_DATE, logsList, newDocumentLog)
                 Else
                     docValidator.setRecordingDateTime(Nothing, DEFAULT_DATE, logsList, newDocumentLog)
@@ -80,7 +80,7 @@ Partial Module modMain
 
             Catch ex As Exception
                 docValidator.setRecordingDateTime(Nothing, DEFAULT_DATE, logsList, newDocumentLog)
-                logsList.Add(ConversionLogWriter.CreateLogEntry(newDocumentLog, "Invalid Rec Date", Nothing, "01/01/1800", oddInstruments, GlobalMethods.EventType.Invalid_Date))
+                logsList.Add(ConversionLogWriter.CreateLogEntry(newDocumentLog, "Invalid Rec Date", Nothing, "01/01/1800", sFiledDate, GlobalMethods.EventType.Invalid_Date))
             End Try
 
             'createDateTimeField
@@ -188,7 +188,7 @@ Partial Module modMain
         Dim sAttachmentID As String = String.Empty
         Dim sFileName As String = String.Empty
         Dim sDocType As String = String.Empty
-        Dim oddInstruments As String
+        Dim sFiledDate As String
         Dim iInstID As Integer = 0
         Dim sDocRef As String
 
@@ -217,14 +217,14 @@ Partial Module modMain
 
 
             'Filed Date  * pass it to pasrsedatetime to return value recdate
-            oddInstruments = GlobalMethods.GetDataField(dataReader, filedDateField)
+            sFiledDate = GlobalMethods.GetDataField(dataReader, filedDateField)
 
             Dim recDate As System.DateTime = Nothing
             ' A bad filed date falls back to DEFAULT_DATE and is logged as Invalid_Date rather
             ' than aborting the record.
             Try
-                If Not String.IsNullOrEmpty(oddInstruments) Then
-                    recDate = GlobalMethods.ParseDateTime(oddInstruments, "RecDate", logsList, newDocumentLog)
+                If Not String.IsNullOrEmpty(sFiledDate) Then
+                    recDate = GlobalMethods.ParseDateTime(sFiledDate, "RecDate", logsList, newDocumentLog)
                     docValidator.setRecordingDateTime(recDate, DEFAULT_DATE, logsList, newDocumentLog)
                 Else
                     docValidator.setRecordingDateTime(Nothing, DEFAULT_DATE, logsList, newDocumentLog)
@@ -232,7 +232,7 @@ Partial Module modMain
 
             Catch ex As Exception
                 docValidator.setRecordingDateTime(Nothing, DEFAULT_DATE, logsList, newDocumentLog)
-                logsList.Add(ConversionLogWriter.CreateLogEntry(newDocumentLog, "Invalid Rec Date", Nothing, "01/01/1800", oddInstruments, GlobalMethods.EventType.Invalid_Date))
+                logsList.Add(ConversionLogWriter.CreateLogEntry(newDocumentLog, "Invalid Rec Date", Nothing, "01/01/1800", sFiledDate, GlobalMethods.EventType.Invalid_Date))
             End Try
 
             'createDateTimeField
