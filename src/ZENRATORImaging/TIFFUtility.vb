@@ -44,14 +44,14 @@ Public Class TIFFUtility
 
             If Not multiPageImage Is Nothing Then
 
-                Dim newDocNumber As String
+                Dim pageFileName As String
 
                 pageCount = multiPageImage.GetFrameCount(FrameDimension.Page)
                 Try
                     For imageCounter As Integer = 1 To pageCount
                         ' Document 12345, page 3 gives 12345-0003.tif. The four-digit padding keeps
                         ' names in page order up to page 9999.
-                        newDocNumber = docNumber & "-" & imageCounter.ToString.PadLeft(4, "0"c) & ".tif"
+                        pageFileName = docNumber & "-" & imageCounter.ToString.PadLeft(4, "0"c) & ".tif"
                         ' SelectActiveFrame counts frames from zero while imageCounter starts at 1.
                         multiPageImage.SelectActiveFrame(FrameDimension.Page, imageCounter - 1)
                         If Not annHandler Is Nothing Then
@@ -61,7 +61,7 @@ Public Class TIFFUtility
                         End If
                         ' A one-frame copy saved through a stream: libgdiplus (Mono) saves every frame of
                         ' multiPageImage and takes a "\" in a path literally.
-                        Using pageStream As New FileStream(destinationPath & newDocNumber, FileMode.Create), page As Bitmap = multiPageImage.Clone(New Rectangle(0, 0, multiPageImage.Width, multiPageImage.Height), multiPageImage.PixelFormat)
+                        Using pageStream As New FileStream(destinationPath & pageFileName, FileMode.Create), page As Bitmap = multiPageImage.Clone(New Rectangle(0, 0, multiPageImage.Width, multiPageImage.Height), multiPageImage.PixelFormat)
                             page.Save(pageStream, tiffEncoder, eParams)
                         End Using
                     Next
@@ -102,7 +102,7 @@ Public Class TIFFUtility
 
             If Not multiPageImage Is Nothing Then
 
-                Dim newDocNumber As String
+                Dim pageFileName As String
 
                 pageCount = multiPageImage.GetFrameCount(FrameDimension.Page)
                 Try
@@ -110,11 +110,11 @@ Public Class TIFFUtility
                         ' This overload joins with an underscore and numbers from startPage, for
                         ' example 12345_0004.tif for the first frame with startPage 4, while the
                         ' annotating overload uses a hyphen.
-                        newDocNumber = docNumber & "_" & (startPage + imageCounter - 1).ToString.PadLeft(4, "0"c) & ".tif"
+                        pageFileName = docNumber & "_" & (startPage + imageCounter - 1).ToString.PadLeft(4, "0"c) & ".tif"
                         multiPageImage.SelectActiveFrame(FrameDimension.Page, imageCounter - 1)
                         ' A one-frame copy saved through a stream: libgdiplus (Mono) saves every frame of
                         ' multiPageImage and takes a "\" in a path literally.
-                        Using pageStream As New FileStream(destinationPath & newDocNumber, FileMode.Create), page As Bitmap = multiPageImage.Clone(New Rectangle(0, 0, multiPageImage.Width, multiPageImage.Height), multiPageImage.PixelFormat)
+                        Using pageStream As New FileStream(destinationPath & pageFileName, FileMode.Create), page As Bitmap = multiPageImage.Clone(New Rectangle(0, 0, multiPageImage.Width, multiPageImage.Height), multiPageImage.PixelFormat)
                             page.Save(pageStream, tiffEncoder, eParams)
                         End Using
                     Next
