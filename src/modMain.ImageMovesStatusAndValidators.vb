@@ -203,7 +203,7 @@ End Module
             iDocID = DocID
         End Sub
 
-        Public Sub setCitynName(ByVal AssessorNumber As String)
+        Public Sub setAssessorNumber(ByVal AssessorNumber As String)
             ' Passes logMessage False, so any value over 30 characters throws instead of being
             ' truncated.
             setAssessorNumber(AssessorNumber, False, Nothing, Nothing)
