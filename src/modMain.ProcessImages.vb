@@ -14,7 +14,7 @@ Partial Module modMain
     ''' </summary>
     Public Sub ProcessImages(ByVal dataReader As Object, ByVal sqlDestConnection As SqlConnection, ByVal cmdDest As SqlCommand, ByVal srcPath As String, ByVal destPath As String, ByVal copyMoveType As CopyOrMoveImage, ByVal logsList As List(Of ConversionLog))
         Dim sql As String = String.Empty
-        Dim scv As New ConversionLog
+        Dim imageLog As New ConversionLog
         Dim invalidImages As List(Of Image) = New List(Of Image)
         Try
             Dim docNumber As String = GetDataField(dataReader, sImageDocumentNumField), docTypeCode As String = GetDataField(dataReader, docInstCodeField)
@@ -140,9 +140,9 @@ Partial Module modMain
                     End If
                 End If
             End If
-            scv.DocID = result
-            scv.DocNumber = docNumber
-            scv.ConversionSection = ConversionSections.Images.ToString()
+            imageLog.DocID = result
+            imageLog.DocNumber = docNumber
+            imageLog.ConversionSection = ConversionSections.Images.ToString()
 
             ' An ID of 0 means no document was found or created, so none of this row's images are
             ' converted.
@@ -161,7 +161,7 @@ Partial Module modMain
             Dim imageRoot As String = String.Empty
             If Not String.IsNullOrEmpty(sImagelocationField) Then
                 imageRoot = GetDataField(dataReader, sImagelocationField)
-                imageRoot = Cleaner.cleanText(imageRoot, logsList, scv)
+                imageRoot = Cleaner.cleanText(imageRoot, logsList, imageLog)
             End If
             'These are used during copy and move images
             GetDataField(dataReader, sImagelocationField)
@@ -243,10 +243,10 @@ Partial Module modMain
                 End If
             Next
         Catch ex As Exception
-            ConversionLogWriter.LogException(scv.DocID, scv.DocNumber, ConversionSections.Images, "Exception occurred converting images", ex, EventType.Exception)
+            ConversionLogWriter.LogException(imageLog.DocID, imageLog.DocNumber, ConversionSections.Images, "Exception occurred converting images", ex, EventType.Exception)
         End Try
         ' The entries the image location's cleaning added belong to this document.
-        StoreLogs(logsList, scv.DocID)
+        StoreLogs(logsList, imageLog.DocID)
     End Sub
 
 #End Region
