@@ -32,7 +32,6 @@ Partial Module modMain
         Dim sDocType As String = String.Empty
         Dim sFiledDate As String
         Dim iInstID As Integer = 0
-        Dim sDocRef As String
 
         Dim depID As Integer
 
@@ -97,12 +96,11 @@ Partial Module modMain
                 ' The new ID is read back after the insert rather than returned by it. Every
                 ' dependent row below uses it.
                 newDocID = GlobalMethods.GetNewRecordID(sqlDestConnection, "Documents")
-                sDocRef = sDocNumber
                 ' Links the new DocID to the source document number, so a converted record can be
                 ' traced back.
                 Dim DocConversion As ConversionKey = New ConversionKey() With {
                     .DocID = newDocID,
-                    .DocumentID = sDocRef,
+                    .DocumentID = sDocNumber,
                     .Department = depID.ToString,
                     .AttachmentID = BURIAL_KEY
                 }
@@ -190,7 +188,6 @@ Partial Module modMain
         Dim sDocType As String = String.Empty
         Dim sFiledDate As String
         Dim iInstID As Integer = 0
-        Dim sDocRef As String
 
         Dim depID As Integer
 
@@ -247,10 +244,9 @@ Partial Module modMain
             ' Otherwise newDocID stays 0.
             If InsertDocRecord(sqlDestConnection, docToValidate) > 0 Then
                 newDocID = GlobalMethods.GetNewRecordID(sqlDestConnection, "Documents")
-                sDocRef = sDocNumber
                 Dim DocConversion As ConversionKey = New ConversionKey() With {
                     .DocID = newDocID,
-                    .DocumentID = sDocRef,
+                    .DocumentID = sDocNumber,
                     .Department = depID.ToString,
                     .AttachmentID = DD_214_KEY
                 }
