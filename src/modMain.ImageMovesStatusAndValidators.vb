@@ -239,8 +239,7 @@ End Module
         Public Function Validate() As ConversionStorage.Domain.AssessorNumber
             ' Never rejects anything. It returns the stored value, which is empty if it was never
             ' set.
-            Dim AssessorNumber As New ConversionStorage.Domain.AssessorNumber With {.DocID = iDocID, .AssessorNumber = sAssessorNumber}
-            Return AssessorNumber
+            Return New ConversionStorage.Domain.AssessorNumber With {.DocID = iDocID, .AssessorNumber = sAssessorNumber}
         End Function
     End Class
 
@@ -283,8 +282,7 @@ End Module
         End Enum
 
         Public Function Validate() As ConversionStorage.Domain.City
-            Dim City As New ConversionStorage.Domain.City With {.CityName = sCityName}
-            Return City
+            Return New ConversionStorage.Domain.City With {.CityName = sCityName}
         End Function
 
     End Class
@@ -413,8 +411,7 @@ End Module
         Public Function Validate() As ConversionStorage.Domain.Customer
             ' Returns Nothing when no name was set, so callers must check for it.
             If Not String.IsNullOrEmpty(sName) Then
-                Dim Customer As New ConversionStorage.Domain.Customer With {.CustName = sName, .CustAddress1 = sAddress1, .CustAddress2 = sAddress2, .CustCity = sCity, .CustState = sState, .CustZip = sZip, .CustPhone = sPhone, .CustFax = sFax, .CustEmail = sEmail, .CustCredit = bCredit, .CustDebit = bDebit, .CustPrintReturnLabels = bPrintReturnLabels, .ExternalID = sExternalID, .Contact = sContact, .Notes = sNotes}
-                Return Customer
+                Return New ConversionStorage.Domain.Customer With {.CustName = sName, .CustAddress1 = sAddress1, .CustAddress2 = sAddress2, .CustCity = sCity, .CustState = sState, .CustZip = sZip, .CustPhone = sPhone, .CustFax = sFax, .CustEmail = sEmail, .CustCredit = bCredit, .CustDebit = bDebit, .CustPrintReturnLabels = bPrintReturnLabels, .ExternalID = sExternalID, .Contact = sContact, .Notes = sNotes}
             Else
                 Return Nothing
             End If
