@@ -197,8 +197,7 @@ Partial Public Class frmMain
         Try
             Me.Cursor = Cursors.WaitCursor
             ' A new Status is made for each run and handed to the report.
-            Dim iStatus As New Status(0)
-            DoConversionReport(connSql, reportFilePath, iStatus)
+            DoConversionReport(connSql, reportFilePath, New Status(0))
         Finally
             Me.Cursor = Cursors.Default
             connSql.Close()
@@ -225,8 +224,7 @@ Partial Public Class frmMain
 
         Try
             Me.Cursor = Cursors.WaitCursor
-            Dim iStatus As New Status(0)
-            FindDocumentsWithoutImages(connSql, iStatus)
+            FindDocumentsWithoutImages(connSql, New Status(0))
         Finally
             Me.Cursor = Cursors.Default
             connSql.Close()
