@@ -21,8 +21,6 @@ Partial Public Class frmMain
         Dim deptConn As New SqlConnection
         Dim server As String
         Dim database As String
-        Dim connString As String
-        Dim sql As String
         Dim dr As SqlDataReader
         Dim cmd As New SqlCommand
 
@@ -33,14 +31,11 @@ Partial Public Class frmMain
         ' The server and database are dropped into a fixed template that uses Windows
         ' authentication, so the Windows account running the tool must have access to the
         ' destination database.
-        connString = Replace(Replace("Data Source=[server];Initial Catalog=[database];Integrated Security=SSPI;", "[database]", database), "[server]", server)
-        deptConn.ConnectionString = connString
+        deptConn.ConnectionString = Replace(Replace("Data Source=[server];Initial Catalog=[database];Integrated Security=SSPI;", "[database]", database), "[server]", server)
         Try
             deptConn.Open()
             cmd.Connection = deptConn
-            sql = "SELECT DeptName FROM Departments ORDER BY DeptName"
-
-            cmd.CommandText = sql
+            cmd.CommandText = "SELECT DeptName FROM Departments ORDER BY DeptName"
 
             dr = cmd.ExecuteReader()
 
@@ -193,7 +188,6 @@ Partial Public Class frmMain
         Dim sourceDataPath As String
         Dim sourceFilesPath As String
         Dim sLogFolder As String
-        Dim sConnString As String
 
         srcSrvrName = txtSrcServer.Text
         sourceDataPath = txtSrcData.Text
@@ -203,9 +197,7 @@ Partial Public Class frmMain
         sourceFilesPath = txtSrcFiles.Text
 
         ' Same Windows-authentication template as LoadDepartments.
-        sConnString = Replace(Replace("Data Source=[server];Initial Catalog=[database];Integrated Security=SSPI;", "[database]", destDBName), "[server]", destSrvrName)
-
-        Dim destConn As New SqlConnection(sConnString)
+        Dim destConn As New SqlConnection(Replace(Replace("Data Source=[server];Initial Catalog=[database];Integrated Security=SSPI;", "[database]", destDBName), "[server]", destSrvrName))
         destConn.Open()
 
         ConversionStorage.DataController.CreateConnectionString(destSrvrName, destDBName)

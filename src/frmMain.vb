@@ -142,10 +142,9 @@ Partial Public Class frmMain
 
         'define the connection and the commnad
         Dim cn As New System.Data.SqlClient.SqlConnection
-        Dim serverName, databaseName, connectionString As String
+        Dim serverName, databaseName As String
         Dim dr As SqlClient.SqlDataReader
         Dim cm As New SqlClient.SqlCommand
-        Dim sqlCmd As String
 
         '__________________________________
         'define the connection string
@@ -155,21 +154,17 @@ Partial Public Class frmMain
         ' Builds a Windows-authentication connection string. For example, server "SQL01" and
         ' database "Records" give "Data Source=SQL01;Initial Catalog=Records;Integrated
         ' Security=SSPI;".
-        connectionString =
+        cn.ConnectionString =
             Replace(Replace("Data Source=[server];Initial Catalog=[database];" _
                             & "Integrated Security=SSPI;", "[database]", databaseName), "[server]", serverName)
 
-
-        cn.ConnectionString = connectionString
         Try
             ' Open and ExecuteReader run before Clear, so if the server or table can't be reached the
             ' exception reaches the caller and the combo box keeps its old items.
             cn.Open()
             cm.Connection = cn
 
-            sqlCmd = "SELECT Name FROM Instruments ORDER BY Name"
-
-            cm.CommandText = sqlCmd
+            cm.CommandText = "SELECT Name FROM Instruments ORDER BY Name"
 
             'Populate grid with data
             dr = cm.ExecuteReader
