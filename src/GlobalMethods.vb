@@ -290,7 +290,7 @@ Public Module GlobalMethods
     End Function
 
     ''' <summary>Adds an EventLogs row for the document (eventType 1 = new/migrated record).</summary>
-    Public Sub InsertEventLogs(ByVal con As SqlConnection, ByVal docID As Integer, ByVal docNumber As String, Optional ByVal eventType As Integer = 1, Optional ByVal userID As Integer = 0)
+    Public Sub InsertEventLogs(ByVal con As SqlConnection, ByVal docID As Integer, ByVal docNumber As String, Optional ByVal eventType As Integer = EventType.Migrated, Optional ByVal userID As Integer = 0)
         ExecuteNonQuery(con, Nothing, "INSERT INTO EventLogs (DocID, DocNumber, EventType, UserID, EventTime) VALUES (@docID, @docNumber, @eventType, @userID, @eventTime)",
                         New SqlParameter("@docID", docID), New SqlParameter("@docNumber", docNumber), New SqlParameter("@eventType", eventType),
                         New SqlParameter("@userID", userID), New SqlParameter("@eventTime", Now))
