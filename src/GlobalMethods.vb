@@ -28,8 +28,7 @@ Public Module GlobalMethods
 
     ''' <summary>
     ''' Names stored in ConversionLog.Type (underscores become spaces for Start_/End_). The value is
-    ''' also the EventLogs event type: callers pass a literal 1 for a migrated document, so
-    ''' Migrated is 1. Exception is 0 because one call passes it in the document ID slot.
+    ''' also the EventLogs event type: Migrated (1) marks a migrated document.
     ''' </summary>
     Public Enum EventType
         Exception = 0
@@ -290,7 +289,7 @@ Public Module GlobalMethods
     End Function
 
     ''' <summary>Adds an EventLogs row for the document (eventType 1 = new/migrated record).</summary>
-    Public Sub InsertEventLogs(ByVal con As SqlConnection, ByVal docID As Integer, ByVal docNumber As String, Optional ByVal eventType As Integer = EventType.Migrated, Optional ByVal userID As Integer = 0)
+    Public Sub InsertEventLogs(ByVal con As SqlConnection, ByVal docID As Integer, ByVal docNumber As String, Optional ByVal eventType As Integer = GlobalMethods.EventType.Migrated, Optional ByVal userID As Integer = 0)
         ExecuteNonQuery(con, Nothing, "INSERT INTO EventLogs (DocID, DocNumber, EventType, UserID, EventTime) VALUES (@docID, @docNumber, @eventType, @userID, @eventTime)",
                         New SqlParameter("@docID", docID), New SqlParameter("@docNumber", docNumber), New SqlParameter("@eventType", eventType),
                         New SqlParameter("@userID", userID), New SqlParameter("@eventTime", Now))
