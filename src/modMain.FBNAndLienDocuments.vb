@@ -25,7 +25,7 @@ Partial Module modMain
         Dim documentID As Integer
         Dim documentNumber As String
         Dim conKey As ConversionStorage.Domain.ConversionKey
-        Dim dictWorkingData As New DocumentsValidator
+        Dim documentsValidator As New DocumentsValidator
         Dim logEntry As New ConversionStorage.Domain.ConversionLog() With {.DocNumber = "Unknown", _
                                                                            .ConversionSection = GlobalMethods.ConversionSections.Documents.ToString}
         Dim documentInstrument As ConversionStorage.Domain.DocumentInstrument
@@ -43,7 +43,7 @@ Partial Module modMain
             ' Uppercasing happens after the fallback, so a missing number is stored as "UNKNOWN".
             ' logEntry keeps the raw value from before cleaning.
             docNumFieldVal = docNumFieldVal.ToUpper()
-            dictWorkingData.setDocNumber(docNumFieldVal)
+            documentsValidator.setDocNumber(docNumFieldVal)
             status.UpdateStatus("Processing FBN doc " & docNumFieldVal, False)
 
             'If document number has a space in it then skip
@@ -54,11 +54,11 @@ Partial Module modMain
 
             'set instr cd
             instCodeFieldVal = "FICNM"
-            dictWorkingData.setInstrumentCode(sqlDestConnection, instCodeFieldVal, logsList, logEntry)
+            documentsValidator.setInstrumentCode(sqlDestConnection, instCodeFieldVal, logsList, logEntry)
 
             instID = GlobalMethods.GetInstIDByCode(sqlDestConnection, instCodeFieldVal)
             deptID = 2
-            dictWorkingData.setDepartmentID(deptID)
+            documentsValidator.setDepartmentID(deptID)
 
             'set rec date
             filedDateVal = GlobalMethods.GetDataField(dataReader, filedDateField)
@@ -68,40 +68,40 @@ Partial Module modMain
                     ' Any exception from parsing falls to the catch below. The recording date then
                     ' uses DEFAULT_DATE and the raw text is logged.
                     recDate = GlobalMethods.ParseDateTime(filedDateVal, "RecDate", logsList, logEntry, "").Value
-                    dictWorkingData.setRecordingDateTime(recDate, DEFAULT_DATE, logsList, logEntry)
+                    documentsValidator.setRecordingDateTime(recDate, DEFAULT_DATE, logsList, logEntry)
                 Else
-                    dictWorkingData.setRecordingDateTime(Nothing, DEFAULT_DATE, logsList, logEntry)
+                    documentsValidator.setRecordingDateTime(Nothing, DEFAULT_DATE, logsList, logEntry)
                 End If
             Catch ex As Exception
-                dictWorkingData.setRecordingDateTime(Nothing, DEFAULT_DATE, logsList, logEntry)
+                documentsValidator.setRecordingDateTime(Nothing, DEFAULT_DATE, logsList, logEntry)
                 logsList.Add(ConversionLogWriter.CreateLogEntry(logEntry, "Invalid Rec Date", Nothing, "01/01/1800", filedDateVal, GlobalMethods.EventType.Invalid_Date))
             End Try
 
 
             'set document date
-            dictWorkingData.setDocumentDate(GlobalMethods.GetDataFieldAsDate(dataReader, "RenewalDate", logsList, logEntry, ""), logsList, logEntry)
+            documentsValidator.setDocumentDate(GlobalMethods.GetDataFieldAsDate(dataReader, "RenewalDate", logsList, logEntry, ""), logsList, logEntry)
 
 
             'get and set returnTo name and address fields
-            dictWorkingData.setReturnTo(GlobalMethods.GetDataField(dataReader, "BusName"), logsList, logEntry)
-            dictWorkingData.setReturnAdd1(GlobalMethods.GetDataField(dataReader, "ReturnAddress1"), logsList, logEntry)
-            dictWorkingData.setReturnAdd2(GlobalMethods.GetDataField(dataReader, "ReturnAddress2"), logsList, logEntry)
+            documentsValidator.setReturnTo(GlobalMethods.GetDataField(dataReader, "BusName"), logsList, logEntry)
+            documentsValidator.setReturnAdd1(GlobalMethods.GetDataField(dataReader, "ReturnAddress1"), logsList, logEntry)
+            documentsValidator.setReturnAdd2(GlobalMethods.GetDataField(dataReader, "ReturnAddress2"), logsList, logEntry)
 
-            dictWorkingData.setCreateDateTime(GlobalMethods.GetDataFieldAsDateTime(dataReader, "CreateDate", logsList, logEntry), logsList, logEntry)
-            dictWorkingData.setLastModDateTime(GlobalMethods.GetDataFieldAsDateTime(dataReader, modifiedDateTimeField, logsList, logEntry), logsList, logEntry)
+            documentsValidator.setCreateDateTime(GlobalMethods.GetDataFieldAsDateTime(dataReader, "CreateDate", logsList, logEntry), logsList, logEntry)
+            documentsValidator.setLastModDateTime(GlobalMethods.GetDataFieldAsDateTime(dataReader, modifiedDateTimeField, logsList, logEntry), logsList, logEntry)
 
             'set notes
-            dictWorkingData.setNotes(GlobalMethods.GetDataField(dataReader, docNotesField), logsList, logEntry)
+            documentsValidator.setNotes(GlobalMethods.GetDataField(dataReader, docNotesField), logsList, logEntry)
 
             terminatedFlag = GlobalMethods.GetDataField(dataReader, "TerminatedFlag")
             If Not String.IsNullOrEmpty(terminatedFlag) Then
-                dictWorkingData.setNotes("Terminated Flag: " & terminatedFlag, logsList, logEntry)
+                documentsValidator.setNotes("Terminated Flag: " & terminatedFlag, logsList, logEntry)
             End If
 
             'set expiration date
-            dictWorkingData.setExpirationDate(GlobalMethods.GetDataFieldAsDate(dataReader, expirationDateField, logsList, logEntry), logsList, logEntry)
+            documentsValidator.setExpirationDate(GlobalMethods.GetDataFieldAsDate(dataReader, expirationDateField, logsList, logEntry), logsList, logEntry)
 
-            document = dictWorkingData.Validate(logsList)
+            document = documentsValidator.Validate(logsList)
 
             If InsertDocRecord(sqlDestConnection, document) > 0 Then
                 'get last doc index inserted
@@ -117,7 +117,7 @@ Partial Module modMain
                                                                                      .AttachmentID = FBN_KEY}
                 ConversionStorage.DataController.ConversionKeyProvider.StoreConversionKey(conKey)
 
-                documentInstrument = dictWorkingData.ValidateDocInstrument(documentID)
+                documentInstrument = documentsValidator.ValidateDocInstrument(documentID)
                 ConversionStorage.DataController.DocumentInstruments.StoreDocumentInstrument(documentInstrument)
 
                 ProcessFBNBusName(dataReader, sqlDestConnection, status, New List(Of ConversionStorage.Domain.ConversionLog))
