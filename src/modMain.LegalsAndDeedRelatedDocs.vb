@@ -234,7 +234,7 @@ Module modMain
                 frmMain.WriteLogEntry("Deed Related Not Converted, doc# not found: " & RelatedDocumentNumber & " Orig Doc#: " & OrigRelatedDocumentNumber)
             End If
         Catch ex As Exception
-            Dim compl As New ConversionLog With
+            Dim exceptionLog As New ConversionLog With
                 {
                     .DocID = DocID,
                     .DocNumber = RelatedDocumentNumber,
@@ -246,7 +246,7 @@ Module modMain
                     .ConversionSection = GlobalMethods.ConversionSections.Related.ToString,
                     .Type = GlobalMethods.EventType.Exception.ToString
                 }
-            logsList.Add(compl)
+            logsList.Add(exceptionLog)
         End Try
 
         If logsList.Any Then
