@@ -24,7 +24,6 @@ Partial Module modMain
     'Convert Lis Penden Legals
     '******************************************************************************************************************
     Public Sub ConvertLisPendenLegals(ByVal conSrc As Object, ByVal sqlDestConnection As SqlConnection)
-        Dim limit As Integer
         Dim dataTable As New DataTable
         Dim sqlCmd As New SqlClient.SqlCommand
         Dim accessCmd As Object
@@ -67,9 +66,7 @@ Partial Module modMain
             recordCount = dataTable.Rows.Count
         End If
 
-        limit = recordCount
-
-        Dim myStatus As New Status(limit)
+        Dim myStatus As New Status(recordCount)
 
         Dim accessDataReader As OdbcDataReader = accessCmd.executeReader()
 
@@ -141,7 +138,6 @@ Partial Module modMain
 #Region "Plat Doc Legals"
 
     Public Sub ConvertPlatDocumentLegals(ByVal conSrc As Object, ByVal sqlDestConnection As SqlConnection)
-        Dim limit As Integer
         Dim dataTable As New DataTable
         Dim sqlCmd As New SqlClient.SqlCommand
         Dim accessCmd As Object
@@ -177,9 +173,7 @@ Partial Module modMain
             recordCount = dataTable.Rows.Count
         End If
 
-        limit = recordCount
-
-        Dim myStatus As New Status(limit)
+        Dim myStatus As New Status(recordCount)
 
         Dim accessDataReader As OdbcDataReader = accessCmd.executeReader()
 
@@ -258,7 +252,6 @@ Partial Module modMain
     'Convert Plat Mineral Legals
     '******************************************************************************************************************
     Public Sub ConvertPlatMineralLegals(ByVal conSrc As Object, ByVal sqlDestConnection As SqlConnection)
-        Dim limit As Integer
         Dim dataTable As New DataTable
         Dim sqlCmd As New SqlClient.SqlCommand
         Dim accessCmd As Object
@@ -299,9 +292,7 @@ Partial Module modMain
             recordCount = dataTable.Rows.Count
         End If
 
-        limit = recordCount
-
-        Dim myStatus As New Status(limit)
+        Dim myStatus As New Status(recordCount)
 
         Dim accessDataReader As OdbcDataReader = accessCmd.executeReader()
 

@@ -72,7 +72,6 @@ Partial Module modMain
         Dim log As New List(Of ConversionStorage.Domain.ConversionLog)
         Dim documentID As Integer = 0
         Dim sDocNumber As String = ""
-        Dim sID As String = ""
         Dim relatedDocNumber As String = ""
         Dim relatedDocID As Integer = 0
         Dim bIsRecorded As Boolean = False
@@ -82,12 +81,10 @@ Partial Module modMain
 
             sDocNumber = GlobalMethods.GetDataField(dataReader, sDocNumberField)
 
-            sID = sDocNumber
-
             status.UpdateStatus("Converting Lis Penedn Related for doc# " & sDocNumber, False)
 
             ' A value of 0 or less means the lis pendens document was not found.
-            documentID = GlobalMethods.GetKeyIdWithAttachment(sqlDestconnection, sID, LIS_PENDEN_KEY)
+            documentID = GlobalMethods.GetKeyIdWithAttachment(sqlDestconnection, sDocNumber, LIS_PENDEN_KEY)
             If documentID > 0 Then
                 relatedDocNumber = GlobalMethods.GetDataField(dataReader, sOrigDocNumberField)
                 If Not String.IsNullOrEmpty(relatedDocNumber) Then
